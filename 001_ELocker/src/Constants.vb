@@ -44,11 +44,11 @@ Friend Module Constants
     Public Const constBytesOfCardid As Integer = 16                                                         'カードＩＤのサイズ
     Public Const constUserIdListSize As Integer = 1000                                                      'ユーザーＩＤシートの範囲
     '<BINDING_UserInfoReg>ユーザーＩＤと登録者情報の対応表の範囲
-    Public constDateBase As DateTime                                                                        '基準日時(00/01/01 0:0:0)
+    Public constDateBase As DateTime = New DateTime(2000, 1, 1, 0, 0, 0)                                                                        '基準日時(00/01/01 0:0:0)
     ''' <summary>
-    ''' These are fields, not Const, so they hold the DateTime default until something assigns them.
+    ''' These are fields, not Const: a DateTime cannot be a Const, so they are assigned at initialisation.
     ''' </summary>
-    Public constDateLimit As DateTime                                                                       '制限日時(99/12/31 23:59:59)
+    Public constDateLimit As DateTime = New DateTime(2099, 12, 31, 23, 59, 59)                                                                       '制限日時(99/12/31 23:59:59)
     '</BINDING_UserInfoReg>
 
     Public Const constBytesOfSerialNumber As Integer = 16                                                   'シリアルナンバーのサイズ

@@ -22,8 +22,8 @@ Friend Module Constants
   ''' LoadCsv rejects a file whose header count is above 1000.
   ''' </summary>
   Public Const constUserIdListSize As Integer = 1000
-  Public constDateBase As DateTime
-  Public constDateLimit As DateTime
+  Public constDateBase As DateTime = New DateTime(2000, 1, 1, 0, 0, 0)
+  Public constDateLimit As DateTime = New DateTime(2099, 12, 31, 23, 59, 59)
   Public Const constBytesOfSerialNumber As Integer = 16
   Public Const constBytesOfCryptKey As Integer = 8
   Public Const constBytesOfCryptIv As Integer = 8

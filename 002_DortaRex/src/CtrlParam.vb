@@ -691,6 +691,7 @@ Public Class CtrlParam
 		' that case WriteLine writes an empty line.
 		sw.WriteLine(Me.SerialNumber)
 		sw.WriteLine("----------------")
+		sw.WriteLine(HeaderName)
 
 		' Some entries are stored as strings and others as raw numbers. CStr at the write step
 		' turns all of them into decimal text, except the BIOS values, which are already eight hex

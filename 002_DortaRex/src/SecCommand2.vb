@@ -1,6 +1,6 @@
-Partial Public Class SecCommand2
+Partial Public Class SecCommandBuilder
 
-    Private mCommand As SecCommand2.ICommand
+    Private mCommand As SecCommandBuilder.ICommand
     Private mCommandType As CommandType
     ''' <summary>
     ''' These are defaults only; the properties below store any value without a range check.
@@ -33,7 +33,7 @@ Partial Public Class SecCommand2
 
     ''' <summary>
     ''' These numbers overlap VendorCommand; Status, for example, is 0 here and &amp;HC there. The
-    ''' code alone does not say which set a packet belongs to, so each SecCommand2 also carries its
+    ''' code alone does not say which set a packet belongs to, so each SecCommandBuilder also carries its
     ''' CommandType.
     ''' </summary>
     Public Enum UserCommand As UShort
@@ -1398,43 +1398,43 @@ Partial Public Class SecCommand2
     ''' <summary>
     ''' Create a CertificateCommand, GetCryptMode command.
     ''' </summary>
-    ''' <returns>A SecCommand2 as a CertificateCommand.</returns>
-    Public Shared Function CreateCertificationGetCryptMode() As SecCommand2
+    ''' <returns>A SecCommandBuilder as a CertificateCommand.</returns>
+    Public Shared Function CreateCertificationGetCryptMode() As SecCommandBuilder
         Dim c As New CertificateCommand_GetCryptMode
         ' Command must be assigned through the property, not the field, so that the code is
         ' converted to network order before marshalling.
         c.Command = CertificateCommand.GetCryptMode
-        Return New SecCommand2(CommandType.Certificate, c)
+        Return New SecCommandBuilder(CommandType.Certificate, c)
     End Function
 
     ''' <summary>
     ''' Create a CertificateCommand, Pass1 command.
     ''' </summary>
-    Public Shared Function CreateCertificatePass1() As SecCommand2
+    Public Shared Function CreateCertificatePass1() As SecCommandBuilder
         Dim c As New CertificateCommand_Pass1
         c.Command = CertificateCommand.Pass1
-        Return New SecCommand2(CommandType.Certificate, c)
+        Return New SecCommandBuilder(CommandType.Certificate, c)
     End Function
 
     ''' <summary>
     ''' Generate a CertificateCommand, Pass2 command.
     ''' </summary>
-    ''' <returns>A SecCommand2 object</returns>
+    ''' <returns>A SecCommandBuilder object</returns>
     Public Shared Function CreateCertificatePass2(ByVal k1 As CryptKey, _
-                                      ByVal k2 As CryptKey) As SecCommand2
+                                      ByVal k2 As CryptKey) As SecCommandBuilder
         Dim c As New CertificateCommand_Pass2
         c.Command = CertificateCommand.Pass2
         ' ToByteArray must give at least 8 bytes for each key, or GetBytes fails when marshalling
         ' the ByValArray.
         c.ControlKey1 = k1.ToByteArray
         c.ControlKey2 = k2.ToByteArray
-        Return New SecCommand2(CommandType.Certificate, c)
+        Return New SecCommandBuilder(CommandType.Certificate, c)
     End Function
 
     Public Shared Function CreateCertificateSetCryptMode(ByVal k1 As CryptKey, _
                                                 ByVal k2 As CryptKey, _
                                                 ByVal k3 As CryptKey, _
-                                                ByVal encrypt As EncryptMode) As SecCommand2
+                                                ByVal encrypt As EncryptMode) As SecCommandBuilder
         Dim c As New CertificateCommand_SetCryptMode
         c.Command = CertificateCommand.SetCryptMode
         ' All three keys need at least 8 bytes. Flags is never set here, so its byte goes out as
@@ -1444,43 +1444,43 @@ Partial Public Class SecCommand2
         c.ControlKey3 = k3.ToByteArray
         ' The flag combination goes out as one byte; EncryptCommand Or EncryptCert sends 3.
         c.EncryptMode = encrypt
-        Return New SecCommand2(CommandType.Certificate, c)
+        Return New SecCommandBuilder(CommandType.Certificate, c)
     End Function
 
-    Public Shared Function CreateCertificateVendorClearCryptMode() As SecCommand2
+    Public Shared Function CreateCertificateVendorClearCryptMode() As SecCommandBuilder
         Dim c As New CertificateCommand_VendorClearCryptMode
         c.Command = CertificateCommand.VendorClearCryptMode
-        Return New SecCommand2(CommandType.Certificate, c)
+        Return New SecCommandBuilder(CommandType.Certificate, c)
     End Function
 
-    Public Shared Function CreateCertificateVendorGetCryptMode() As SecCommand2
+    Public Shared Function CreateCertificateVendorGetCryptMode() As SecCommandBuilder
         Dim c As New CertificateCommand_VendorGetCryptMode
         c.Command = CertificateCommand.VendorGetCryptMode
-        Return New SecCommand2(CommandType.Certificate, c)
+        Return New SecCommandBuilder(CommandType.Certificate, c)
     End Function
 
-    Public Shared Function CreateCertificateVendorPass1() As SecCommand2
+    Public Shared Function CreateCertificateVendorPass1() As SecCommandBuilder
         Dim c As New CertificateCommand_VendorPass1
         c.Command = CertificateCommand.VendorPass1
-        Return New SecCommand2(CommandType.Certificate, c)
+        Return New SecCommandBuilder(CommandType.Certificate, c)
     End Function
 
     Public Shared Function CreateCertificateVendorPass2(ByVal k1 As CryptKey, _
-                                      ByVal k2 As CryptKey) As SecCommand2
+                                      ByVal k2 As CryptKey) As SecCommandBuilder
         Dim c As New CertificateCommand_VendorPass2
 
         c.Command = CertificateCommand.VendorPass2
         ' Both keys need at least 8 bytes for marshalling.
         c.ControlKey1 = k1.ToByteArray
         c.ControlKey2 = k2.ToByteArray
-        Return New SecCommand2(CommandType.Certificate, c)
+        Return New SecCommandBuilder(CommandType.Certificate, c)
 
     End Function
 
     Public Shared Function CreateCertificateVendorSetCryptMode(ByVal k1 As CryptKey, _
                                                 ByVal k2 As CryptKey, _
                                                 ByVal k3 As CryptKey, _
-                                                ByVal encrypt As EncryptMode) As SecCommand2
+                                                ByVal encrypt As EncryptMode) As SecCommandBuilder
         Dim c As New CertificateCommand_VendorSetCryptMode
         c.Command = CertificateCommand.VendorSetCryptMode
         ' The same rules apply as for the user-side set: three keys of at least 8 bytes, with
@@ -1489,91 +1489,91 @@ Partial Public Class SecCommand2
         c.ControlKey2 = k2.ToByteArray
         c.ControlKey3 = k3.ToByteArray
         c.EncryptMode = encrypt
-        Return New SecCommand2(CommandType.Certificate, c)
+        Return New SecCommandBuilder(CommandType.Certificate, c)
 
     End Function
 
-    Public Shared Function CreateUserClearFelicaCustomId() As SecCommand2
+    Public Shared Function CreateUserClearFelicaCustomId() As SecCommandBuilder
         Dim c As New UserCommand_ClearFelicaCustomId
         c.Command = UserCommand.ClearFelicaCustomId
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
-    Public Shared Function CreateUserClearMifareCustomId() As SecCommand2
+    Public Shared Function CreateUserClearMifareCustomId() As SecCommandBuilder
         Dim c As New UserCommand_ClearMifareCustomId
         c.Command = UserCommand.ClearMifareCustomId
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
-    Public Shared Function CreateUserClearRegist() As SecCommand2
+    Public Shared Function CreateUserClearRegist() As SecCommandBuilder
         Dim c As New UserCommand_ClearRegist
         c.Command = UserCommand.ClearRegist
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
-    Public Shared Function CreateUserClearUserId(ByVal id As Cardid) As SecCommand2
+    Public Shared Function CreateUserClearUserId(ByVal id As Cardid) As SecCommandBuilder
         Dim c As New UserCommand_ClearUserId
         c.Command = UserCommand.ClearUserId
         ' Only the ID is filled in; IdSize and IdMode go out as zero. Cardid.ToByteArray must give
         ' at least 16 bytes.
         c.UserId = id.ToByteArray
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
-    Public Shared Function CreateUserClearUserIdAll() As SecCommand2
+    Public Shared Function CreateUserClearUserIdAll() As SecCommandBuilder
         Dim c As New UserCommand_ClearUserIdAll
         c.Command = UserCommand.ClearUserIdAll
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
-    Public Shared Function CreateUserClearUserLog() As SecCommand2
+    Public Shared Function CreateUserClearUserLog() As SecCommandBuilder
         Dim c As New UserCommand_ClearUserLog
         c.Command = UserCommand.ClearUserLog
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
-    Public Shared Function CreateUserGetCardInfo() As SecCommand2
+    Public Shared Function CreateUserGetCardInfo() As SecCommandBuilder
         Dim c As New UserCommand_GetCardInfo
         c.Command = UserCommand.GetCardInfo
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
-    Public Shared Function CreateUserGetCtrlParam(ByVal number As ParameterNumber) As SecCommand2
+    Public Shared Function CreateUserGetCtrlParam(ByVal number As ParameterNumber) As SecCommandBuilder
         Dim c As New UserCommand_GetCtrlParam
         c.Command = UserCommand.GetParam
         ' ParameterNumber widens to UShort and is then swapped to network order by the Number
         ' setter.
         c.Number = number
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
-    Public Shared Function CreateUserGetDateAndTime() As SecCommand2
+    Public Shared Function CreateUserGetDateAndTime() As SecCommandBuilder
         Dim c As New UserCommand_GetDateAndTime
         c.Command = UserCommand.GetDateAndTime
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
-    Public Shared Function CreateUserGetFelicaCustomId(ByVal index As Byte) As SecCommand2
+    Public Shared Function CreateUserGetFelicaCustomId(ByVal index As Byte) As SecCommandBuilder
         Dim c As New UserCommand_GetFelicaCustomId
         c.Command = UserCommand.GetFelicaCustomId
         c.Index = index
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
-    Public Shared Function CreateUserGetMifareCustomId(ByVal index As Byte) As SecCommand2
+    Public Shared Function CreateUserGetMifareCustomId(ByVal index As Byte) As SecCommandBuilder
         Dim c As New UserCommand_GetMifareCustomId
         c.Command = UserCommand.GetMifareCustomId
         c.Index = index
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
-    Public Shared Function CreateUserGetSerialNumber() As SecCommand2
+    Public Shared Function CreateUserGetSerialNumber() As SecCommandBuilder
         Dim c As New UserCommand_GetSerialNumber
         c.Command = UserCommand.GetSerialNumber
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
-    Public Shared Function CreateUserGetUserId(ByVal first As Boolean) As SecCommand2
+    Public Shared Function CreateUserGetUserId(ByVal first As Boolean) As SecCommandBuilder
         Dim c As New UserCommand_GetUserId
         c.Command = UserCommand.GetUserId
         ' The flag goes out as a single byte: True sends 1 and False sends 0.
@@ -1582,10 +1582,10 @@ Partial Public Class SecCommand2
         Else
             c.First = 0
         End If
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
-    Public Shared Function CreateUserGetUserLog(ByVal first As Boolean, ByVal ev As LogType) As SecCommand2
+    Public Shared Function CreateUserGetUserLog(ByVal first As Boolean, ByVal ev As LogType) As SecCommandBuilder
         Dim c As New UserCommand_GetUserLog
         c.Command = UserCommand.GetUserLog
         If first Then
@@ -1597,18 +1597,18 @@ Partial Public Class SecCommand2
         c.StartDate = 0
         ' CByte throws OverflowException for a LogType value outside 0 to 255.
         c.Event = CByte(ev)
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
-    Public Shared Function CreateUserSetCtrlParam(ByVal number As ParameterNumber, ByVal param As UInteger) As SecCommand2
+    Public Shared Function CreateUserSetCtrlParam(ByVal number As ParameterNumber, ByVal param As UInteger) As SecCommandBuilder
         Dim c As New UserCommand_SetCtrlParam
         c.Command = UserCommand.SetParam
         c.Number = number
         c.Parameter = param
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
-    Public Shared Function CreateUserSetDateAndTime(ByVal dt As Date) As SecCommand2
+    Public Shared Function CreateUserSetDateAndTime(ByVal dt As Date) As SecCommandBuilder
         Dim c As New UserCommand_SetDateAndTime
         c.Command = UserCommand.SetDateAndTime
         Dim d As UInt32
@@ -1620,7 +1620,7 @@ Partial Public Class SecCommand2
         Dim ts As TimeSpan = dt - constDateBase
         d = CUInt(ts.TotalSeconds)
         c.SetDate = d
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
     ''' <summary>
@@ -1630,7 +1630,7 @@ Partial Public Class SecCommand2
                                              ByVal service As UInt16, _
                                              ByVal block As Byte, _
                                              ByVal offset As Byte, _
-                                             ByVal count As Byte) As SecCommand2
+                                             ByVal count As Byte) As SecCommandBuilder
         Dim c As New UserCommand_SetFelicaCustomId
         c.Command = UserCommand.SetFelicaCustomId
         c.Index = index
@@ -1640,7 +1640,7 @@ Partial Public Class SecCommand2
         c.Block = block
         c.Offset = offset
         c.Count = count
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
     Public Shared Function CreateUserSetMifareCustomId(ByVal index As Byte, _
@@ -1648,7 +1648,7 @@ Partial Public Class SecCommand2
                                              ByVal offset As Byte, _
                                              ByVal count As Byte, _
                                              ByVal authmode As MifareAuthMode, _
-                                             ByVal key As MifareKey) As SecCommand2
+                                             ByVal key As MifareKey) As SecCommandBuilder
         Dim c As New UserCommand_SetMifareCustomId
         c.Command = UserCommand.SetMifareCustomId
         c.Index = index
@@ -1658,12 +1658,12 @@ Partial Public Class SecCommand2
         c.AuthMode = authmode
         ' MifareKey.ToByteArray must give at least 6 bytes to fill Key.
         c.Key = key.ToByteArray
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
     Public Shared Function CreateUserSetUserId(ByVal id As Cardid, _
                                                 ByVal size As Byte, _
-                                                ByVal mode As IdMode) As SecCommand2
+                                                ByVal mode As IdMode) As SecCommandBuilder
         Dim c As New UserCommand_SetUserId
         c.Command = UserCommand.SetUserId
         ' Cardid.ToByteArray must give at least 16 bytes. mode is narrowed with CByte, which
@@ -1671,115 +1671,115 @@ Partial Public Class SecCommand2
         c.Id = id.ToByteArray
         c.IdSize = size
         c.IdMode = CByte(mode)
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
 
-    Public Shared Function CreateUserStatus() As SecCommand2
+    Public Shared Function CreateUserStatus() As SecCommandBuilder
         Dim c As New UserCommand_Status
         c.Command = UserCommand.Status
-        Return New SecCommand2(CommandType.User, c)
+        Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
-    Public Shared Function CreateVendorClearCtrlParam() As SecCommand2
+    Public Shared Function CreateVendorClearCtrlParam() As SecCommandBuilder
         Dim c As New VendorCommand_ClearCtrlParam
         c.Command = VendorCommand.ClearCtrlParam
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorClearMifareCustomId() As SecCommand2
+    Public Shared Function CreateVendorClearMifareCustomId() As SecCommandBuilder
         Dim c As New VendorCommand_ClearMifareCustomId
         c.Command = VendorCommand.ClearMifareCustomId
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorClearParamAll() As SecCommand2
+    Public Shared Function CreateVendorClearParamAll() As SecCommandBuilder
         Dim c As New VendorCommand_ClearParamAll
         c.Command = VendorCommand.ClearParamAll
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorClearRegist() As SecCommand2
+    Public Shared Function CreateVendorClearRegist() As SecCommandBuilder
         Dim c As New VendorCommand_ClearRegist
         c.Command = VendorCommand.ClearRegist
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorClearUserIdAll() As SecCommand2
+    Public Shared Function CreateVendorClearUserIdAll() As SecCommandBuilder
         Dim c As New VendorCommand_ClearUserIdAll
         c.Command = VendorCommand.ClearUserIdAll
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorClearUserLog() As SecCommand2
+    Public Shared Function CreateVendorClearUserLog() As SecCommandBuilder
         Dim c As New VendorCommand_ClearUserLog
         c.Command = VendorCommand.ClearUserLog
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
 
-    Public Shared Function CreateVendorClearVendorLog() As SecCommand2
+    Public Shared Function CreateVendorClearVendorLog() As SecCommandBuilder
         Dim c As New VendorCommand_ClearVendorLog
         c.Command = VendorCommand.ClearVendorLog
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorCloseKey() As SecCommand2
+    Public Shared Function CreateVendorCloseKey() As SecCommandBuilder
         Dim c As New VendorCommand_CloseKey
         c.Command = VendorCommand.CloseKey
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorGetCardInfo() As SecCommand2
+    Public Shared Function CreateVendorGetCardInfo() As SecCommandBuilder
         Dim c As New VendorCommand_GetCardInfo
         c.Command = VendorCommand.GetCardInfo
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
     ''' <summary>
     ''' A plain UShort lets parameter numbers with no ParameterNumber name be requested.
     ''' </summary>
-    Public Shared Function CreateVendorGetCtrlParam(ByVal number As UShort) As SecCommand2
+    Public Shared Function CreateVendorGetCtrlParam(ByVal number As UShort) As SecCommandBuilder
         Dim c As New VendorCommand_GetCtrlParam
         c.Command = VendorCommand.GetParam
         c.Number = number
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorGetDateAndTime() As SecCommand2
+    Public Shared Function CreateVendorGetDateAndTime() As SecCommandBuilder
         Dim c As New VendorCommand_GetDateAndTime
         c.Command = VendorCommand.GetDateAndTime
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorGetFelicaCustomId(ByVal index As Byte) As SecCommand2
+    Public Shared Function CreateVendorGetFelicaCustomId(ByVal index As Byte) As SecCommandBuilder
         Dim c As New VendorCommand_GetFelicaCustomId
         ' The vendor code here is GetFelicaCustomIdParam (&HF), not a value from UserCommand.
         c.Command = VendorCommand.GetFelicaCustomIdParam
         c.Index = index
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorGetMifareCustomId(ByVal index As Byte) As SecCommand2
+    Public Shared Function CreateVendorGetMifareCustomId(ByVal index As Byte) As SecCommandBuilder
         Dim c As New VendorCommand_GetMifareCustomId
         c.Command = VendorCommand.GetMifareCustomId
         c.Index = index
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorGetSerialNumber() As SecCommand2
+    Public Shared Function CreateVendorGetSerialNumber() As SecCommandBuilder
         Dim c As New VendorCommand_GetSerialNumber
         c.Command = VendorCommand.GetSerialNumber
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorStatus() As SecCommand2
+    Public Shared Function CreateVendorStatus() As SecCommandBuilder
         Dim c As New VendorCommand_Status
         c.Command = VendorCommand.Status
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorGetUserId(ByVal first As Boolean) As SecCommand2
+    Public Shared Function CreateVendorGetUserId(ByVal first As Boolean) As SecCommandBuilder
         Dim c As New VendorCommand_GetUserId
         c.Command = VendorCommand.GetUserId
         If first Then
@@ -1787,10 +1787,10 @@ Partial Public Class SecCommand2
         Else
             c.First = 0
         End If
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorGetVendorLog(ByVal first As Boolean, ByVal ev As LogType) As SecCommand2
+    Public Shared Function CreateVendorGetVendorLog(ByVal first As Boolean, ByVal ev As LogType) As SecCommandBuilder
         Dim c As New VendorCommand_GetVendorLog
         c.Command = VendorCommand.GetVendorLog
         If first Then
@@ -1802,30 +1802,30 @@ Partial Public Class SecCommand2
         ' StartDate is always zero from this factory, and the event code must fit in one byte.
         c.StartDate = 0
         c.Event = CByte(ev)
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorGetVersion() As SecCommand2
+    Public Shared Function CreateVendorGetVersion() As SecCommandBuilder
         Dim c As New VendorCommand_GetVersion
         c.Command = VendorCommand.GetVersion
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorOpenKey() As SecCommand2
+    Public Shared Function CreateVendorOpenKey() As SecCommandBuilder
         Dim c As New VendorCommand_OpenKey
         c.Command = VendorCommand.OpenKey
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorSetCtrlParam(ByVal number As ParameterNumber, ByVal param As UInteger) As SecCommand2
+    Public Shared Function CreateVendorSetCtrlParam(ByVal number As ParameterNumber, ByVal param As UInteger) As SecCommandBuilder
         Dim c As New VendorCommand_SetCtrlParam
         c.Command = VendorCommand.SetParam
         c.Number = number
         c.Parameter = param
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorSetDateAndTime(ByVal dt As Date) As SecCommand2
+    Public Shared Function CreateVendorSetDateAndTime(ByVal dt As Date) As SecCommandBuilder
         Dim c As New VendorCommand_SetDateAndTime
         c.Command = VendorCommand.SetDateAndTime
         Dim d As UInt32
@@ -1834,14 +1834,14 @@ Partial Public Class SecCommand2
         Dim ts As TimeSpan = dt - constDateBase
         d = CUInt(ts.TotalSeconds)
         c.SetDate = d
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
     Public Shared Function CreateVendorSetFelicaCustomId(ByVal index As Byte, _
                                              ByVal service As UInt16, _
                                              ByVal block As Byte, _
                                              ByVal offset As Byte, _
-                                             ByVal count As Byte) As SecCommand2
+                                             ByVal count As Byte) As SecCommandBuilder
         Dim c As New VendorCommand_SetFelicaCustomId
         ' The vendor code here is SetFelicaCustomIdParam (&HE).
         c.Command = VendorCommand.SetFelicaCustomIdParam
@@ -1850,7 +1850,7 @@ Partial Public Class SecCommand2
         c.Block = block
         c.Offset = offset
         c.Count = count
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
     Public Shared Function CreateVendorSetMifareCustomId(ByVal index As Byte, _
@@ -1858,7 +1858,7 @@ Partial Public Class SecCommand2
                                              ByVal offset As Byte, _
                                              ByVal count As Byte, _
                                              ByVal auth As MifareAuthMode, _
-                                             ByVal key As MifareKey) As SecCommand2
+                                             ByVal key As MifareKey) As SecCommandBuilder
         Dim c As New VendorCommand_SetMifareCustomId
         c.Command = VendorCommand.SetMifareCustomId
         c.Index = index
@@ -1868,10 +1868,10 @@ Partial Public Class SecCommand2
         c.AuthMode = auth
         ' MifareKey.ToByteArray must give at least 6 bytes.
         c.Key = key.ToByteArray
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorSetSerialNumber(ByVal number As String) As SecCommand2
+    Public Shared Function CreateVendorSetSerialNumber(ByVal number As String) As SecCommandBuilder
         Dim c As New VendorCommand_SetSerialNumber
         c.Command = VendorCommand.SetSerialNumber
         Dim encoding As System.Text.Encoding = System.Text.Encoding.ASCII
@@ -1879,65 +1879,65 @@ Partial Public Class SecCommand2
         ' Fewer than 16 characters leave the array short of SizeConst, and GetBytes then fails.
         ' Nothing makes GetBytes of the encoding throw ArgumentNullException.
         c.SerialNumber = encoding.GetBytes(number)
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
     Public Shared Function CreateVendorSetUserId(ByVal id As Cardid, _
                                                 ByVal size As Byte, _
-                                                ByVal mode As IdMode) As SecCommand2
+                                                ByVal mode As IdMode) As SecCommandBuilder
         Dim c As New VendorCommand_SetUserId
         c.Command = VendorCommand.SetUserId
         ' The card ID array must hold at least 16 bytes, and mode must fit in one byte.
         c.UserId = id.ToByteArray
         c.IdSize = size
         c.IdMode = CByte(mode)
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorTestBuzzer() As SecCommand2
+    Public Shared Function CreateVendorTestBuzzer() As SecCommandBuilder
         Dim c As New VendorCommand_TestBuzzer
         c.Command = VendorCommand.TestBuzzer
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorTestLed() As SecCommand2
+    Public Shared Function CreateVendorTestLed() As SecCommandBuilder
         Dim c As New VendorCommand_TestLed
         c.Command = VendorCommand.TestLed
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
 
-    Public Shared Function CreateVendorLateralCommand(ByVal command As String) As SecCommand2
+    Public Shared Function CreateVendorLateralCommand(ByVal command As String) As SecCommandBuilder
         Dim c As New VendorCommand_LateralCommand
         c.Command = VendorCommand.LateralCommand
         Dim encoding As System.Text.Encoding = System.Text.Encoding.ASCII
         ' ASCII encoding gives one byte per character, so the string needs at least 30 characters
         ' to fill the field. Nothing throws ArgumentNullException.
         c.LateralCommand = encoding.GetBytes(command)
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
-    Public Shared Function CreateVendorUpdateFirmware() As SecCommand2
+    Public Shared Function CreateVendorUpdateFirmware() As SecCommandBuilder
         Dim c As New VendorCommand_UpdateFirmware
         c.Command = VendorCommand.UpdateFirmware
-        Return New SecCommand2(CommandType.Vendor, c)
+        Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 
 
     ''' <summary>
     ''' Keep alive command. There are no parameters.
     ''' </summary>
-    Public Shared Function CreateKeepAlive() As SecCommand2
+    Public Shared Function CreateKeepAlive() As SecCommandBuilder
         ' No command structure is attached, so GetBytes returns Nothing for this command.
-        Return New SecCommand2(CommandType.KeepAlive, Nothing)
+        Return New SecCommandBuilder(CommandType.KeepAlive, Nothing)
     End Function
 
     ''' <summary>
     ''' Exit communication with the device.
     ''' </summary>
-    Public Shared Function CreateExitCommunication() As SecCommand2
+    Public Shared Function CreateExitCommunication() As SecCommandBuilder
         ' No command structure is attached, so GetBytes returns Nothing for this command.
-        Return New SecCommand2(CommandType.ExitCommunication, Nothing)
+        Return New SecCommandBuilder(CommandType.ExitCommunication, Nothing)
     End Function
 
     ''' <summary>
@@ -1946,7 +1946,7 @@ Partial Public Class SecCommand2
     ''' is the wire layout. For Nothing it returns Nothing, which is what keep-alive and
     ''' exit-communication commands carry.
     ''' </summary>
-    Public Shared Function GetBytes(ByVal command As SecCommand2.ICommand) As Byte()
+    Public Shared Function GetBytes(ByVal command As SecCommandBuilder.ICommand) As Byte()
         Dim b() As Byte
         ' This reads as (command Is Nothing) = False, so the marshalling branch runs only for a
         ' real command.
@@ -1990,7 +1990,7 @@ Partial Public Class SecCommand2
     ''' Neither argument is checked. cmd may be Nothing, and the factories rely on this for the
     ''' parameterless commands.
     ''' </summary>
-    Public Sub New(ByVal type As CommandType, ByVal cmd As SecCommand2.ICommand)
+    Public Sub New(ByVal type As CommandType, ByVal cmd As SecCommandBuilder.ICommand)
         MyBase.New()
         mCommandType = type
         mCommand = cmd
