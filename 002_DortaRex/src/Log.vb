@@ -315,7 +315,7 @@ Public Class Log
                 _type = CType(Convert.ToUInt16(LenArray(1), 16), LogFileType)
                 CtrlCompanyCode = Convert.ToUInt16(LenArray(2), 16)
                 IdMode = CType(Convert.ToInt32(LenArray(3), 16), IdMode)
-                IdSize = Convert.ToInt32(LenArray(4), 16)
+                IdSize = Convert.ToInt32(LenArray(4))
                 Dim baseyear As Integer = CInt(LenArray(5))
                 Dim basemonth As Integer = CInt(LenArray(6))
                 Dim basedate As Integer = CInt(LenArray(7))

@@ -239,7 +239,7 @@ Public Class UserId
         ' Base-16 conversion accepts the "0x" prefix that SaveCsv writes. Field 1 is not read.
         cc = Convert.ToUInt16(elements(2), 16)
         ct = CType(Convert.ToInt32(elements(3), 16), IdMode)
-        cs = Convert.ToByte(elements(4), 16)
+        cs = Convert.ToByte(elements(4))
         year = CInt(elements(5))
         month = CInt(elements(6))
         day = CInt(elements(7))
