@@ -1,0 +1,73 @@
+-- SecureStorage database schema. The build makes SecureStorage.mdb (a SQLite file) beside the exe from it.
+-- Text compares without case, as Jet does. Dates are text yyyy/MM/dd HH:mm:ss, so they compare and sort in time order.
+
+-- Doors (lockers) and the board data read from them
+CREATE TABLE DOORS (
+    DOORNO      INTEGER,
+    DOORTYPE    INTEGER,
+    BOARDNO     TEXT COLLATE NOCASE,
+    SERIALNO    TEXT COLLATE NOCASE,
+    LOTNO       TEXT COLLATE NOCASE,
+    NOTES       TEXT COLLATE NOCASE,
+    COMPANYCODE TEXT COLLATE NOCASE,
+    SYNCTIME    TEXT
+);
+
+-- Card users; USERSID is an autonumber
+CREATE TABLE USERS (
+    USERSID   INTEGER PRIMARY KEY AUTOINCREMENT,
+    IDM       TEXT COLLATE NOCASE,
+    EMPCD     TEXT COLLATE NOCASE,
+    ENCRYPTID TEXT COLLATE NOCASE,
+    EMPNM     TEXT COLLATE NOCASE,
+    EMPKN     TEXT COLLATE NOCASE,
+    VALIDFLG  INTEGER,
+    VALIDTERM TEXT COLLATE NOCASE,
+    CERTFLG   INTEGER,
+    NOTES     TEXT COLLATE NOCASE
+);
+
+-- Which user may open which door
+CREATE TABLE DOORUSER (
+    DOORNO  INTEGER,
+    USERSID INTEGER
+);
+
+-- Open/lock history read from the doors
+CREATE TABLE OPENHISTWORK (
+    HISTTIME     TEXT,
+    STATUS       TEXT COLLATE NOCASE,
+    IDM          TEXT COLLATE NOCASE,
+    DOORNO       INTEGER,
+    EMPNM        TEXT COLLATE NOCASE,
+    HISTGETTIME  TEXT,
+    CARDCATEGORY TEXT COLLATE NOCASE,
+    LATESTFLG    INTEGER
+);
+
+-- Login accounts; AUTH 0 is an administrator, 1 a general user
+CREATE TABLE CERTIFICATE (
+    USERID TEXT COLLATE NOCASE PRIMARY KEY,
+    PASSWD TEXT COLLATE NOCASE,
+    AUTH   INTEGER,
+    USERNM TEXT COLLATE NOCASE
+);
+
+CREATE TABLE CSVWORK (
+    IDM       TEXT COLLATE NOCASE,
+    EMPCD     TEXT COLLATE NOCASE,
+    EMPNM     TEXT COLLATE NOCASE,
+    EMPKN     TEXT COLLATE NOCASE,
+    VALIDFLG  INTEGER,
+    VALIDTERM TEXT COLLATE NOCASE,
+    CERTFLG   INTEGER,
+    USERNOTES TEXT COLLATE NOCASE,
+    DOORNO    INTEGER
+);
+
+CREATE TABLE USERREGWORK (
+    IDM TEXT COLLATE NOCASE
+);
+
+-- The first administrator: user ID admin, password admin
+INSERT INTO CERTIFICATE (USERID, PASSWD, AUTH, USERNM) VALUES ('admin', 'admin', 0, '管理者');
