@@ -232,6 +232,9 @@ Public Class UserId
       reader = New StreamReader(filename, Encoding.Default)
       s = reader.ReadLine()
       elements = s.Split(separator)
+      For i = 0 To elements.Length - 1
+        elements(i) = elements(i).Trim
+      Next
       ' If the header has fewer than 11 fields, count stays 0, no items are read, and the header
       ' values keep their defaults.
       If elements.Length >= 11 Then

@@ -122,6 +122,7 @@ Public Class SecPort
     Private WithEvents TimerSerialTimeout As New Timers.Timer
     Private WithEvents TimerSerialRetry As New Timers.Timer
     Private WithEvents TimerSerialResponse As New Timers.Timer
+    Private WithEvents TimerSerialPoll As New Timers.Timer(10)
 #End Region
 
     Public ReadOnly Property UserRandomKey1() As CryptKey
@@ -302,6 +303,7 @@ Public Class SecPort
         SyncLock mSync
             If mCmdPhase = CmdPhase.Disconnect Then
                 Serial.Open()
+                TimerSerialPoll.Start()
                 mCmdPhase = CmdPhase.Idle
             End If
         End SyncLock
@@ -312,6 +314,7 @@ Public Class SecPort
             SyncLock mSync
                 mCmdPhase = CmdPhase.Disconnect
             End SyncLock
+            TimerSerialPoll.Stop()
             If Serial.IsOpen Then
                 Serial.Close()
             End If
@@ -637,6 +640,12 @@ Public Class SecPort
         Dim ar As AsyncResult = CType(result, AsyncResult)
         Dim d As AsyncSerialDataReceived = CType(ar.AsyncDelegate, AsyncSerialDataReceived)
         d.EndInvoke(result)
+    End Sub
+    ' Mono never raises DataReceived: this poll runs the same receive path once bytes have arrived.
+    Private Sub TimerSerialPoll_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles TimerSerialPoll.Elapsed
+        If Serial.IsOpen AndAlso 0 < Serial.BytesToRead Then
+            SerialDataReceived()
+        End If
     End Sub
     Private Sub Serial_DataReceived(ByVal sender As System.Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles Serial.DataReceived
         mAsyncSerialDataReceived.BeginInvoke(AddressOf SerialDataReceivedResult, Nothing)
