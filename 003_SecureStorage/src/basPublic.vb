@@ -4,20 +4,6 @@ Imports DAO
 Module basPublic
 
     ''' <summary>
-    ''' Extend Function
-    ''' </summary>
-    Public Declare Function GetPrivateProfileStringA Lib "kernel32" (ByVal Sname As String, ByVal Iname As String, ByVal Def As String, ByVal ret As String, ByVal size As Short, ByVal Fname As String) As Short
-
-    ''' <summary>
-    ''' Extend Function
-    ''' </summary>
-    Public Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (
-         ByVal lpApplicationName As String,
-         ByVal lpKeyName As String,
-         ByVal lpString As String,
-         ByVal lpFileName As String) As Integer
-
-    ''' <summary>
     ''' Inserts are ignored because no argument array is supplied.
     ''' </summary>
     Public Const FORMAT_MESSAGE_IGNORE_INSERTS As Integer = &H200
@@ -26,18 +12,6 @@ Module basPublic
     ''' Language id &amp;H400 is MAKELANGID(LANG_NEUTRAL, SUBLANG_DEFAULT).
     ''' </summary>
     Public Const PROCESS_DEFAULT_LANGUAGE As Integer = &H400
-
-    ''' <summary>
-    ''' Extend Function
-    ''' </summary>
-    Public Declare Function FormatMessage Lib "kernel32" Alias "FormatMessageA" (
-    ByVal dwFlags As Integer,
-    ByRef lpSource As String,
-    ByVal dwMessageId As Integer,
-    ByVal dwLanguageId As Integer,
-    ByVal lpBuffer As String,
-    ByVal nSize As Integer,
-    ByRef Arguments As Integer) As Integer
 
     ''' <summary>
     ''' Extend Function
@@ -53,11 +27,6 @@ Module basPublic
     ''' Extend Function
     ''' </summary>
     Public Declare Sub GetLastErrMsg Lib "ReadFelica.dll" (ByVal pszErrMsg As String, ByVal dwBufSize As Integer)
-
-    ''' <summary>
-    ''' Extend Function
-    ''' </summary>
-    Public Declare Function SSFCDecrypt Lib "ReadFelica.dll" (ByVal idm As String, ByVal length As Short, ByVal data As String, retval As String) As Integer
 
     Public Structure SSFCINFO
         ''' <summary>
@@ -88,14 +57,6 @@ Module basPublic
     Public strIDMUID As String = ""
     Public strID As String = ""
     Public strUSERID As String = ""
-
-    ''' <summary>
-    ''' Extend Function
-    ''' </summary>
-    Public Declare Function CreateProcess Lib "kernel32.dll" Alias "CreateProcessA" (ByVal lpApplicationName As String,
-            ByVal lpCommandLine As String, ByRef lpProcessAttributes As SECURITY_ATTRIBUTES, ByRef lpThreadAttributes As SECURITY_ATTRIBUTES,
-            ByVal bInheritHandles As Integer, ByVal dwCreationFlags As Integer, ByVal lpEnvironment As String,
-            ByVal lpCurrentDriectory As String, ByRef lpStartupInfo As STARTUPINFO, ByRef lpProcessInformation As PROCESS_INFORMATION) As Integer
 
     ''' <summary>
     ''' Pointer and handle fields are declared as 32-bit Integer, so this layout matches Win32 only
@@ -146,21 +107,6 @@ Module basPublic
         Dim dwProcessId As Integer
         Dim dwThreadId As Integer
     End Structure
-
-    ''' <summary>
-    ''' Extend Function
-    ''' </summary>
-    Public Declare Function WaitForSingleObject Lib "kernel32.dll" (ByVal hHandle As Integer,
-            ByVal dwMilliseconds As Integer) As Integer
-    ''' <summary>
-    ''' Extend Function
-    ''' </summary>
-    Public Declare Function GetExitCodeProcess Lib "kernel32.dll" (ByVal hProcess As Integer,
-            ByRef lpExitCode As Integer) As Integer
-    ''' <summary>
-    ''' Extend Function
-    ''' </summary>
-    Public Declare Function CloseHandle Lib "kernel32.dll" (ByVal hObject As Integer) As Integer
 
     Public Const SW_HIDE As Short = 0
     Public Const STATUS_WAIT_0 As Integer = &H0

@@ -2,6 +2,27 @@ Imports DAO
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
 Module modDI
+
+    ' ログ出力用（subOutputSysLog / subOutputSqlLog）
+    Private Const NameSpaceName As String = "SecureStorage."
+    Private Const ClassName As String = "modDI."
+    Private Const METHOD_START As Short = 0
+    Private Const METHOD_END As Short = 1
+
+    ''' <summary>
+    ''' メソッドの開始・終了をイベントログ（SecureEvent.log）に出力する
+    ''' </summary>
+    Private Sub subOutputSysLog(ByVal methodName As String, ByVal iMode As Short)
+        Call subOutputLog(methodName & IIf(iMode = METHOD_START, " 開始", " 終了"), 0)
+    End Sub
+
+    ''' <summary>
+    ''' 実行したSQLをイベントログ（SecureEvent.log）に出力する
+    ''' </summary>
+    Private Sub subOutputSqlLog(ByVal stSql As String)
+        Call subOutputLog("SQL：" & stSql, 0)
+    End Sub
+
     ''' <summary>
     ''' 扉情報の初期化を行う
     ''' </summary>

@@ -6,6 +6,26 @@ Imports Microsoft.VisualBasic.Compatibility.VB6
 ''' notes, 11 USERSID, 12 pending change, 13 ENCRYPTID, 14 door numbers.
 ''' </summary>
 Module modUI
+
+    ''' <summary>
+    ''' 運用タイプ（SYSTEMINFO.DataType、設定タブの運用タイプの並び順）
+    ''' </summary>
+    Public Enum DataType As Short
+        dtIDmOnly = 0   ' Felica IDm運用
+        dtID = 1        ' Felica ID運用
+        dtUIDOnly = 2   ' Mifare UID運用
+        dtUID = 3       ' Mifare ID運用
+        dtIDm = 4       ' TypeB ID運用
+    End Enum
+
+    ''' <summary>
+    ''' subOutputLogの出力レベル
+    ''' </summary>
+    Public Enum LogMode As Short
+        lgSuccesso = 0  ' 正常
+        lgError = 1     ' 異常
+    End Enum
+
     Public Sub subInit_UI(ByVal frm As frmMain)
 
         Dim dt As DataTable

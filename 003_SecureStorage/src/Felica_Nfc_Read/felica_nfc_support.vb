@@ -175,6 +175,49 @@ ByVal lpString As String) As UInteger
         mFeliCaNfcDllWrapperClass = New felica_nfc_dll_wrapper()
     End Sub
 
+    Public Function init() As Boolean
+        Dim ret As Boolean
+        Dim card_find_message As UInteger
+        Dim card_enable_message As UInteger
+
+        card_find_message = RegisterWindowMessage(msg_str_of_find)
+        If card_find_message = 0 Then
+            Console.Write("Failed: RegisterWindowMessage" & ControlChars.Lf)
+            Return False
+        End If
+        card_enable_message = RegisterWindowMessage(msg_str_of_enable)
+        If card_enable_message = 0 Then
+            Console.Write("Failed: RegisterWindowMessage" & ControlChars.Lf)
+            Return False
+        End If
+
+        mMessageHandler = New MessageHandler(card_find_message, card_enable_message)
+        If mListenerWindow.WatchMessage(card_find_message) = False Then
+            Console.Write("Failed: WatchMessage" & ControlChars.Lf)
+            Return False
+        End If
+        If mListenerWindow.WatchMessage(card_enable_message) = False Then
+            Console.Write("Failed: WatchMessage" & ControlChars.Lf)
+            Return False
+        End If
+        AddHandler mListenerWindow.handler, AddressOf mMessageHandler.messageHandlerFunc
+
+        ret = mFeliCaNfcDllWrapperClass.FeliCaLibNfcInitialize()
+        If ret = False Then
+            Console.Write("Failed: FeliCaLibNfcInitialize" & ControlChars.Lf)
+            Return False
+        End If
+
+        ret = mFeliCaNfcDllWrapperClass.FeliCaLibNfcOpen("usb0")
+        If ret = False Then
+            Console.Write("Failed: FeliCaLibNfcOpen" & ControlChars.Lf)
+            Call ErrorRoutine()
+            Return False
+        End If
+
+        Return True
+    End Function
+
     Private mNfcId() As Byte = Nothing
     Public ReadOnly Property NfcId() As Byte()
         Get
