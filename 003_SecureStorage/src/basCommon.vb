@@ -987,4 +987,11 @@ iSetXml_Err:
         arrayGetSSFCInfo = retVal
     End Function
 
+    '**********************************************************************
+    '* COMオブジェクトを解放する（COMでないオブジェクトは何もしない）
+    '**********************************************************************
+    Sub subReleaseComObject(ByVal obj As Object)
+        If Runtime.InteropServices.Marshal.IsComObject(obj) Then Runtime.InteropServices.Marshal.ReleaseComObject(obj)
+    End Sub
+
 End Module

@@ -769,19 +769,19 @@ ERROR_EXIT:
                 If Not IsNothing(objSheets) Then
                     ' Each COM reference is released and Quit is called, so the hidden Excel
                     ' process can exit.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(objSheets)
+                    subReleaseComObject(objSheets)
                     objSheets = Nothing
                 End If
                 If Not IsNothing(objBook) Then
                     ' Close(False) closes without saving or prompting; a prompt could never be
                     ' answered while Excel is hidden.
                     objBook.Close(False)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(objBook)
+                    subReleaseComObject(objBook)
                     objBook = Nothing
                 End If
                 If Not IsNothing(objExcel) Then
                     objExcel.Quit()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(objExcel)
+                    subReleaseComObject(objExcel)
                     objExcel = Nothing
                 End If
                 If Not IsNothing(rsNwd) Then
@@ -824,7 +824,7 @@ ERROR_EXIT:
         objRange.NumberFormatLocal = "@"
         ' Every Range, Border and Cell is released right after use; references left open keep
         ' Excel running after Quit.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objRange)
+        subReleaseComObject(objRange)
         objRange = Nothing
 
         '列ヘッダーに罫線をセット
@@ -835,100 +835,100 @@ ERROR_EXIT:
         ' LineStyle 1 is a continuous line. Borders indexes 7 to 11 are the left, top, bottom,
         ' right and inside vertical edges.
         objBorder.LineStyle = 1
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objBorder)
+        subReleaseComObject(objBorder)
         objBorder = Nothing
 
         'Left assignment
         objBorder = objRange.Borders(7)
         objBorder.LineStyle = 1
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objBorder)
+        subReleaseComObject(objBorder)
         objBorder = Nothing
 
         'Bottom assignment
         objBorder = objRange.Borders(9)
         objBorder.LineStyle = 1
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objBorder)
+        subReleaseComObject(objBorder)
         objBorder = Nothing
 
         'Right assignment
         objBorder = objRange.Borders(10)
         objBorder.LineStyle = 1
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objBorder)
+        subReleaseComObject(objBorder)
         objBorder = Nothing
 
         'Vertical assignment
         objBorder = objRange.Borders(11)
         objBorder.LineStyle = 1
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objBorder)
+        subReleaseComObject(objBorder)
         objBorder = Nothing
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objRange)
+        subReleaseComObject(objRange)
         objRange = Nothing
 
         'ヘッダー項目をセット
         objCell = obj.Cells(1, 1)
         objCell.value = "扉番号"
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+        subReleaseComObject(objCell)
         objCell = Nothing
         objCell = obj.Cells(1, 2)
         objCell.value = "備考"
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+        subReleaseComObject(objCell)
         objCell = Nothing
         objCell = obj.Cells(1, 3)
         objCell.value = "企業コード"
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+        subReleaseComObject(objCell)
         objCell = Nothing
         objCell = obj.Cells(1, 4)
         objCell.value = "基板番号"
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+        subReleaseComObject(objCell)
         objCell = Nothing
         objCell = obj.Cells(1, 5)
         objCell.value = "シリアルNo"
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+        subReleaseComObject(objCell)
         objCell = Nothing
         objCell = obj.Cells(1, 6)
         objCell.value = "ロットNo"
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+        subReleaseComObject(objCell)
         objCell = Nothing
         objCell = obj.Cells(1, 7)
         objCell.value = "R/Wタイプ"
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+        subReleaseComObject(objCell)
         objCell = Nothing
         objCell = obj.Cells(1, 8)
         objCell.value = "同期時刻"
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+        subReleaseComObject(objCell)
         objCell = Nothing
         objCell = obj.Cells(1, 9)
         objCell.value = strIDMUID
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+        subReleaseComObject(objCell)
         objCell = Nothing
         objCell = obj.Cells(1, 10)
         objCell.value = strID
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+        subReleaseComObject(objCell)
         objCell = Nothing
         objCell = obj.Cells(1, 11)
         objCell.value = "氏名"
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+        subReleaseComObject(objCell)
         objCell = Nothing
         objCell = obj.Cells(1, 12)
         objCell.value = "氏名カナ"
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+        subReleaseComObject(objCell)
         objCell = Nothing
         objCell = obj.Cells(1, 13)
         objCell.value = "有無効フラグ"
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+        subReleaseComObject(objCell)
         objCell = Nothing
         objCell = obj.Cells(1, 14)
         objCell.value = "有効期限"
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+        subReleaseComObject(objCell)
         objCell = Nothing
         objCell = obj.Cells(1, 15)
         objCell.value = "認証フラグ"
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+        subReleaseComObject(objCell)
         objCell = Nothing
         objCell = obj.Cells(1, 16)
         objCell.value = "利用者備考"
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+        subReleaseComObject(objCell)
         objCell = Nothing
 
         ' Data starts on row 2, under the header; each recordset row becomes one sheet row.
@@ -939,117 +939,117 @@ ERROR_EXIT:
             'Top assignment
             objBorder = objRange.Borders(8)
             objBorder.LineStyle = 1
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objBorder)
+            subReleaseComObject(objBorder)
             objBorder = Nothing
 
             'Left assignment
             objBorder = objRange.Borders(7)
             objBorder.LineStyle = 1
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objBorder)
+            subReleaseComObject(objBorder)
             objBorder = Nothing
 
             'Bottom assignment
             objBorder = objRange.Borders(9)
             objBorder.LineStyle = 1
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objBorder)
+            subReleaseComObject(objBorder)
             objBorder = Nothing
 
             'Right assignment
             objBorder = objRange.Borders(10)
             objBorder.LineStyle = 1
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objBorder)
+            subReleaseComObject(objBorder)
             objBorder = Nothing
 
             'Vertical assignment
             objBorder = objRange.Borders(11)
             objBorder.LineStyle = 1
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objBorder)
+            subReleaseComObject(objBorder)
             objBorder = Nothing
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objRange)
+            subReleaseComObject(objRange)
             objRange = Nothing
 
             '扉番号
             objCell = obj.Cells(i, 1)
             objCell.value = stChkNull(oRec.Fields("DOORNO").Value, 1)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+            subReleaseComObject(objCell)
             objCell = Nothing
             '扉備考
             objCell = obj.Cells(i, 2)
             objCell.value = stChkNull(oRec.Fields("NOTES_DOOR").Value, 1)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+            subReleaseComObject(objCell)
             objCell = Nothing
             '企業コード
             objCell = obj.Cells(i, 3)
             objCell.value = stChkNull(oRec.Fields("COMPANYCODE").Value, 1)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+            subReleaseComObject(objCell)
             objCell = Nothing
             '基板番号
             objCell = obj.Cells(i, 4)
             objCell.value = stChkNull(oRec.Fields("BOARDNO").Value, 1)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+            subReleaseComObject(objCell)
             objCell = Nothing
             'シリアルNo
             objCell = obj.Cells(i, 5)
             objCell.value = stChkNull(oRec.Fields("SERIALNO").Value, 1)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+            subReleaseComObject(objCell)
             objCell = Nothing
             'ロットNo
             objCell = obj.Cells(i, 6)
             objCell.value = stChkNull(oRec.Fields("LOTNO").Value, 1)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+            subReleaseComObject(objCell)
             objCell = Nothing
             'R/Wタイプ
             objCell = obj.Cells(i, 7)
             ' The door type, valid flag and certification flag codes are turned into display text;
             ' the other fields are written as stored.
             objCell.value = stGetDoorTypeCodeData(stChkNull(oRec.Fields("DOORTYPE").Value, 1))
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+            subReleaseComObject(objCell)
             objCell = Nothing
             '同期時刻
             objCell = obj.Cells(i, 8)
             objCell.value = stChkNull(oRec.Fields("SYNCTIME").Value, 1)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+            subReleaseComObject(objCell)
             objCell = Nothing
             '登録IDm
             objCell = obj.Cells(i, 9)
             objCell.value = stChkNull(oRec.Fields("IDM").Value, 1)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+            subReleaseComObject(objCell)
             objCell = Nothing
             '表示ID
             objCell = obj.Cells(i, 10)
             objCell.value = stChkNull(oRec.Fields("EMPCD").Value, 1)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+            subReleaseComObject(objCell)
             objCell = Nothing
             '氏名
             objCell = obj.Cells(i, 11)
             objCell.value = stChkNull(oRec.Fields("EMPNM").Value, 1)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+            subReleaseComObject(objCell)
             objCell = Nothing
             '氏名カナ
             objCell = obj.Cells(i, 12)
             objCell.value = stChkNull(oRec.Fields("EMPKN").Value, 1)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+            subReleaseComObject(objCell)
             objCell = Nothing
             '有効無効フラグ
             objCell = obj.Cells(i, 13)
             objCell.value = stGetValidFlgCodeData(stChkNull(oRec.Fields("VALIDFLG").Value, 1))
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+            subReleaseComObject(objCell)
             objCell = Nothing
             '有効期限
             objCell = obj.Cells(i, 14)
             objCell.value = stChkNull(oRec.Fields("VALIDTERM").Value, 1)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+            subReleaseComObject(objCell)
             objCell = Nothing
             '認証フラグ
             objCell = obj.Cells(i, 15)
             objCell.value = stGetCertFlgCodeData(stChkNull(oRec.Fields("CERTFLG").Value, 1))
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+            subReleaseComObject(objCell)
             objCell = Nothing
             '利用者備考
             objCell = obj.Cells(i, 16)
             objCell.value = stChkNull(oRec.Fields("NOTES_USER").Value, 1)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCell)
+            subReleaseComObject(objCell)
             objCell = Nothing
 
             i = i + 1

@@ -260,7 +260,7 @@ Module modHI
             Finally
 
                 If Not IsNothing(exSheets) Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(exSheets)
+                    subReleaseComObject(exSheets)
                     exSheets = Nothing
                 End If
 
@@ -268,13 +268,13 @@ Module modHI
                     ' The book is closed without saving again, since SaveAs has already written
                     ' it.
                     exBook.Close(False)
-                    Runtime.InteropServices.Marshal.ReleaseComObject(exBook)
+                    subReleaseComObject(exBook)
                     exBook = Nothing
                 End If
 
                 If Not IsNothing(ex) Then
                     ex.Quit()
-                    Runtime.InteropServices.Marshal.ReleaseComObject(ex)
+                    subReleaseComObject(ex)
                     ex = Nothing
                 End If
 
@@ -314,7 +314,7 @@ Module modHI
         myRange.NumberFormatLocal = "@"
         ' Each COM object is released as soon as it has been used; a reference left open can keep
         ' Excel running after Quit.
-        Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+        subReleaseComObject(myRange)
         myRange = Nothing
 
         '見出セルを印刷する(行単位）
@@ -325,75 +325,75 @@ Module modHI
         ' Borders 7-11 are the left, top, bottom, right and inside vertical edges. LineStyle 1 is
         ' a continuous line.
         myBorderWork.LineStyle = 1
-        Runtime.InteropServices.Marshal.ReleaseComObject(myBorderWork)
+        subReleaseComObject(myBorderWork)
         myBorderWork = Nothing
         myBorderWork = myRange.Borders(7)
         myBorderWork.LineStyle = 1
-        Runtime.InteropServices.Marshal.ReleaseComObject(myBorderWork)
+        subReleaseComObject(myBorderWork)
         myBorderWork = Nothing
         myBorderWork = myRange.Borders(9)
         myBorderWork.LineStyle = 1
-        Runtime.InteropServices.Marshal.ReleaseComObject(myBorderWork)
+        subReleaseComObject(myBorderWork)
         myBorderWork = Nothing
         myBorderWork = myRange.Borders(10)
         myBorderWork.LineStyle = 1
-        Runtime.InteropServices.Marshal.ReleaseComObject(myBorderWork)
+        subReleaseComObject(myBorderWork)
         myBorderWork = Nothing
         myBorderWork = myRange.Borders(11)
         myBorderWork.LineStyle = 1
-        Runtime.InteropServices.Marshal.ReleaseComObject(myBorderWork)
+        subReleaseComObject(myBorderWork)
         myBorderWork = Nothing
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+        subReleaseComObject(myRange)
         myRange = Nothing
 
         myRange = objSheets.Cells(1, 1)
 
         myRange.value = "扉番号"
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+        subReleaseComObject(myRange)
         myRange = Nothing
         myRange = objSheets.Cells(1, 2)
 
         myRange.value = "備考"
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+        subReleaseComObject(myRange)
         myRange = Nothing
         myRange = objSheets.Cells(1, 3)
 
         myRange.value = "開錠時刻"
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+        subReleaseComObject(myRange)
         myRange = Nothing
         myRange = objSheets.Cells(1, 4)
 
         myRange.value = strUSERID
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+        subReleaseComObject(myRange)
         myRange = Nothing
         myRange = objSheets.Cells(1, 5)
 
         myRange.value = "氏名"
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+        subReleaseComObject(myRange)
         myRange = Nothing
         myRange = objSheets.Cells(1, 6)
 
         myRange.value = "状態"
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+        subReleaseComObject(myRange)
         myRange = Nothing
         myRange = objSheets.Cells(1, 7)
 
         myRange.value = "カード分類"
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+        subReleaseComObject(myRange)
         myRange = Nothing
         myRange = objSheets.Cells(1, 8)
 
         myRange.value = "履歴取得日"
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+        subReleaseComObject(myRange)
         myRange = Nothing
 
         ' Row 1 holds the headings, so data starts at row 2. With no records only the headings are
@@ -407,25 +407,25 @@ Module modHI
 
             myBorderWork = myRange.Borders(8) '罫線
             myBorderWork.LineStyle = 1
-            Runtime.InteropServices.Marshal.ReleaseComObject(myBorderWork)
+            subReleaseComObject(myBorderWork)
             myBorderWork = Nothing
             myBorderWork = myRange.Borders(7)
             myBorderWork.LineStyle = 1
-            Runtime.InteropServices.Marshal.ReleaseComObject(myBorderWork)
+            subReleaseComObject(myBorderWork)
             myBorderWork = Nothing
             myBorderWork = myRange.Borders(9)
             myBorderWork.LineStyle = 1
-            Runtime.InteropServices.Marshal.ReleaseComObject(myBorderWork)
+            subReleaseComObject(myBorderWork)
             myBorderWork = Nothing
             myBorderWork = myRange.Borders(10)
             myBorderWork.LineStyle = 1
-            Runtime.InteropServices.Marshal.ReleaseComObject(myBorderWork)
+            subReleaseComObject(myBorderWork)
             myBorderWork = Nothing
             myBorderWork = myRange.Borders(11)
             myBorderWork.LineStyle = 1
-            Runtime.InteropServices.Marshal.ReleaseComObject(myBorderWork)
+            subReleaseComObject(myBorderWork)
             myBorderWork = Nothing
-            Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+            subReleaseComObject(myRange)
             myRange = Nothing
 
 
@@ -434,56 +434,56 @@ Module modHI
 
             myRange.value = stChkNull(oRec.Fields("DOORNO").Value, 1)
 
-            Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+            subReleaseComObject(myRange)
             myRange = Nothing
 
             myRange = objSheets.Cells(row, 2)
 
             myRange.value = stChkNull(oRec.Fields("NOTES").Value, 1)
 
-            Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+            subReleaseComObject(myRange)
             myRange = Nothing
 
             myRange = objSheets.Cells(row, 3)
 
             myRange.value = stChkNull(oRec.Fields("HISTTIME").Value, 1)
 
-            Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+            subReleaseComObject(myRange)
             myRange = Nothing
 
             myRange = objSheets.Cells(row, 4)
 
             myRange.value = stChkNull(oRec.Fields("IDM").Value, 1)
 
-            Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+            subReleaseComObject(myRange)
             myRange = Nothing
 
             myRange = objSheets.Cells(row, 5)
 
             myRange.value = stChkNull(oRec.Fields("EMPNM").Value, 1)
 
-            Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+            subReleaseComObject(myRange)
             myRange = Nothing
 
             myRange = objSheets.Cells(row, 6)
 
             myRange.value = stChkNull(oRec.Fields("STATUS").Value, 1)
 
-            Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+            subReleaseComObject(myRange)
             myRange = Nothing
 
             myRange = objSheets.Cells(row, 7)
 
             myRange.value = stChkNull(oRec.Fields("CARDCATEGORY").Value, 1)
 
-            Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+            subReleaseComObject(myRange)
             myRange = Nothing
 
             myRange = objSheets.Cells(row, 8)
 
             myRange.value = stChkNull(oRec.Fields("HISTGETTIME").Value, 1)
 
-            Runtime.InteropServices.Marshal.ReleaseComObject(myRange)
+            subReleaseComObject(myRange)
             myRange = Nothing
 
             row = row + 1

@@ -818,7 +818,7 @@ ERR_UPD:
                 MsgBox(ex.ToString)
             Finally
                 If IsNothing(sht) = False Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(sht)
+                    subReleaseComObject(sht)
                     sht = Nothing
                 End If
 
@@ -826,13 +826,13 @@ ERR_UPD:
                     ' Close(False) discards changes so closing never prompts; the file was already
                     ' saved above.
                     wbk.Close(False)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(wbk)
+                    subReleaseComObject(wbk)
                     wbk = Nothing
                 End If
 
                 If IsNothing(xls) = False Then
                     xls.Quit()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(xls)
+                    subReleaseComObject(xls)
                     xls = Nothing
                 End If
 
@@ -871,7 +871,7 @@ ERR_UPD:
             Range.NumberFormatLocal = "@"
             ' Each COM object is released right after use so no leftover reference keeps Excel
             ' running.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Range)
+            subReleaseComObject(Range)
             Range = Nothing
 
             Range = .Range("A1:O1")
@@ -879,102 +879,102 @@ ERR_UPD:
             ' and LineStyle 1 is a continuous line.
             Border = Range.Borders(8)
             Border.LineStyle = 1
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Border)
+            subReleaseComObject(Border)
             Border = Nothing
             Border = Range.Borders(7)
             Border.LineStyle = 1
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Border)
+            subReleaseComObject(Border)
             Border = Nothing
             Border = Range.Borders(9)
             Border.LineStyle = 1
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Border)
+            subReleaseComObject(Border)
             Border = Nothing
             Border = Range.Borders(10)
             Border.LineStyle = 1
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Border)
+            subReleaseComObject(Border)
             Border = Nothing
             Border = Range.Borders(11)
             Border.LineStyle = 1
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Border)
+            subReleaseComObject(Border)
             Border = Nothing
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Range)
+            subReleaseComObject(Range)
             Range = Nothing
 
             ' The headers in row 1 match the fifteen data columns A to O written below, so keep
             ' both lists in the same order.
             Cell = .Cells(1, 1)
             Cell.value = strIDMUID
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+            subReleaseComObject(Cell)
             Cell = Nothing
 
             Cell = .Cells(1, 2)
             Cell.value = "氏名"
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+            subReleaseComObject(Cell)
             Cell = Nothing
 
             Cell = .Cells(1, 3)
             Cell.value = strID
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+            subReleaseComObject(Cell)
             Cell = Nothing
 
             Cell = .Cells(1, 4)
             Cell.value = "氏名カナ"
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+            subReleaseComObject(Cell)
             Cell = Nothing
 
             Cell = .Cells(1, 5)
             Cell.value = "有無効フラグ"
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+            subReleaseComObject(Cell)
             Cell = Nothing
 
             Cell = .Cells(1, 6)
             Cell.value = "カード有効期間"
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+            subReleaseComObject(Cell)
             Cell = Nothing
 
             Cell = .Cells(1, 7)
             Cell.value = "認証フラグ"
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+            subReleaseComObject(Cell)
             Cell = Nothing
 
             Cell = .Cells(1, 8)
             Cell.value = "利用者備考"
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+            subReleaseComObject(Cell)
             Cell = Nothing
 
             Cell = .Cells(1, 9)
             Cell.value = "扉番号"
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+            subReleaseComObject(Cell)
             Cell = Nothing
 
             Cell = .Cells(1, 10)
             Cell.value = "扉備考"
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+            subReleaseComObject(Cell)
             Cell = Nothing
 
             Cell = .Cells(1, 11)
             Cell.value = "企業コード"
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+            subReleaseComObject(Cell)
             Cell = Nothing
 
             Cell = .Cells(1, 12)
             Cell.value = "基板番号"
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+            subReleaseComObject(Cell)
             Cell = Nothing
 
             Cell = .Cells(1, 13)
             Cell.value = "シリアルNo"
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+            subReleaseComObject(Cell)
             Cell = Nothing
 
             Cell = .Cells(1, 14)
             Cell.value = "ロットNo"
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+            subReleaseComObject(Cell)
             Cell = Nothing
 
             Cell = .Cells(1, 15)
             Cell.value = "R/Wタイプ"
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+            subReleaseComObject(Cell)
             Cell = Nothing
 
             ' Data starts in row 2, one line per recordset row.
@@ -984,100 +984,100 @@ ERR_UPD:
                 Range = .Range("A" & lngRowCount & ":O" & lngRowCount)
                 Border = Range.Borders(8)
                 Border.LineStyle = 1
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Border)
+                subReleaseComObject(Border)
                 Border = Nothing
                 Border = Range.Borders(7)
                 Border.LineStyle = 1
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Border)
+                subReleaseComObject(Border)
                 Border = Nothing
                 Border = Range.Borders(9)
                 Border.LineStyle = 1
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Border)
+                subReleaseComObject(Border)
                 Border = Nothing
                 Border = Range.Borders(10)
                 Border.LineStyle = 1
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Border)
+                subReleaseComObject(Border)
                 Border = Nothing
                 Border = Range.Borders(11)
                 Border.LineStyle = 1
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Border)
+                subReleaseComObject(Border)
                 Border = Nothing
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Range)
+                subReleaseComObject(Range)
                 Range = Nothing
 
                 Cell = .Cells(lngRowCount, 1)
                 Cell.value = stChkNull(oRec.Fields("IDM").Value, 1)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+                subReleaseComObject(Cell)
                 Cell = Nothing
 
                 Cell = .Cells(lngRowCount, 2)
                 Cell.value = stChkNull(oRec.Fields("EMPNM").Value, 1)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+                subReleaseComObject(Cell)
                 Cell = Nothing
 
                 Cell = .Cells(lngRowCount, 3)
                 Cell.value = stChkNull(oRec.Fields("EMPCD").Value, 1)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+                subReleaseComObject(Cell)
                 Cell = Nothing
 
                 Cell = .Cells(lngRowCount, 4)
                 Cell.value = stChkNull(oRec.Fields("EMPKN").Value, 1)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+                subReleaseComObject(Cell)
                 Cell = Nothing
 
                 Cell = .Cells(lngRowCount, 5)
                 Cell.value = stGetValidFlgCodeData(stChkNull(oRec.Fields("VALIDFLG").Value, 1))
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+                subReleaseComObject(Cell)
                 Cell = Nothing
 
                 Cell = .Cells(lngRowCount, 6)
                 Cell.value = stChkNull(oRec.Fields("VALIDTERM").Value, 1)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+                subReleaseComObject(Cell)
                 Cell = Nothing
 
                 Cell = .Cells(lngRowCount, 7)
                 Cell.value = stGetCertFlgCodeData(stChkNull(oRec.Fields("CERTFLG").Value, 1))
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+                subReleaseComObject(Cell)
                 Cell = Nothing
 
                 Cell = .Cells(lngRowCount, 8)
                 Cell.value = stChkNull(oRec.Fields("NOTES_USER").Value, 1)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+                subReleaseComObject(Cell)
                 Cell = Nothing
 
                 Cell = .Cells(lngRowCount, 9)
                 Cell.value = stChkNull(oRec.Fields("DOORNO").Value, 1)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+                subReleaseComObject(Cell)
                 Cell = Nothing
 
                 Cell = .Cells(lngRowCount, 10)
                 Cell.value = stChkNull(oRec.Fields("NOTES_DOOR").Value, 1)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+                subReleaseComObject(Cell)
                 Cell = Nothing
 
                 Cell = .Cells(lngRowCount, 11)
                 Cell.value = stChkNull(oRec.Fields("COMPANYCODE").Value, 1)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+                subReleaseComObject(Cell)
                 Cell = Nothing
 
                 Cell = .Cells(lngRowCount, 12)
                 Cell.value = stChkNull(oRec.Fields("BOARDNO").Value, 1)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+                subReleaseComObject(Cell)
                 Cell = Nothing
 
                 Cell = .Cells(lngRowCount, 13)
                 Cell.value = stChkNull(oRec.Fields("SERIALNO").Value, 1)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+                subReleaseComObject(Cell)
                 Cell = Nothing
 
                 Cell = .Cells(lngRowCount, 14)
                 Cell.value = stChkNull(oRec.Fields("LOTNO").Value, 1)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+                subReleaseComObject(Cell)
                 Cell = Nothing
 
                 Cell = .Cells(lngRowCount, 15)
                 Cell.value = stGetDoorTypeCodeData(stChkNull(oRec.Fields("DOORTYPE").Value, 1))
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(Cell)
+                subReleaseComObject(Cell)
                 Cell = Nothing
 
                 lngRowCount = lngRowCount + 1
