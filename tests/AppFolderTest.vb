@@ -32,6 +32,7 @@ Public MustInherit Class AppFolderTest
         tSysInfo.LogPtnCnt = 2
         tSysInfo.LogPtn = {New LOGDISP With {.STime = "06:00", .ETime = "22:00", .Color = "&H000000"},
                            New LOGDISP With {.STime = "22:00", .ETime = "06:00", .Color = "&HFF0000"}}
+        iAuth = 0   ' an administrator: all tabs usable
     End Sub
 
     Protected Sub Sql(ByVal command As String)
@@ -57,7 +58,7 @@ Public MustInherit Class AppFolderTest
         Return text
     End Function
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
         Directory.Delete(mDir, True)
     End Sub
 
