@@ -1,6 +1,9 @@
 ' Stands in for felica_nfc_dll_wrapper, the NFC reader library: one reader holding the card the FELICA_CARD environment variable names.
 Option Strict On
 Imports System.Collections.Generic
+Imports System.Reflection
+Imports System.Runtime.InteropServices
+Imports System.Windows.Forms
 
 Namespace Felica_Nfc_Read
     ''' <summary>
@@ -15,6 +18,18 @@ Namespace Felica_Nfc_Read
         Private Shared mTarget As UInteger
         Private Shared mCard As String()
         Private Shared mBlocks As List(Of Byte())
+        Private Shared mDevInfo As IntPtr = Marshal.AllocHGlobal(64)
+
+        <DllImport("User32.dll")>
+        Private Shared Function RegisterWindowMessage(ByVal lpString As String) As UInteger
+        End Function
+
+        ''' <summary>Posts the message registered under name to the poll window through the WinForms message queue (Mono's XplatUI.PostMessage).</summary>
+        Private Shared Sub Post(ByVal name As String, ByVal lParam As IntPtr)
+            Dim swf = GetType(Control).Assembly, msg = swf.GetType("System.Windows.Forms.Msg")
+            swf.GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage", BindingFlags.NonPublic Or BindingFlags.Static, Nothing,
+                {GetType(IntPtr), msg, GetType(IntPtr), GetType(IntPtr)}, Nothing).Invoke(Nothing, {mHwnd, [Enum].ToObject(msg, RegisterWindowMessage(name)), IntPtr.Zero, lParam})
+        End Sub
 
         Private Shared Function Fail(ByVal code As UInteger) As Boolean
             mLastError = code
@@ -58,6 +73,22 @@ Namespace Felica_Nfc_Read
         Public Function FeliCaLibNfcStartPollMode(ByVal target_device As UInteger) As Boolean
             If Not mOpen Then Return Fail(2)
             mTarget = target_device : mPolling = True
+            ' A card of a polled kind is found: DEVICE_INFO (target_device, then the device data at 4) goes with the find message.
+            Dim felica = mCard IsNot Nothing AndAlso mCard.Length > 1, kind = If(felica, 2UI, 1UI)
+            If mCard Is Nothing OrElse (kind And mTarget) = 0 Then Return True
+            For i = 0 To 63
+                Marshal.WriteByte(mDevInfo, i, 0)
+            Next
+            Marshal.WriteInt32(mDevInfo, 0, CInt(kind))
+            If felica Then
+                Marshal.Copy(Hex(mCard(0)), 0, mDevInfo + 12, 8)
+                Marshal.Copy(Hex(mCard(1)), 0, mDevInfo + 20, 8)
+            Else
+                Dim uid = Hex(mCard(0))
+                Marshal.WriteByte(mDevInfo, 11, CByte(uid.Length))
+                Marshal.Copy(uid, 0, mDevInfo + 12, uid.Length)
+            End If
+            Post(mFindMsg, mDevInfo)
             Return True
         End Function
 
@@ -69,6 +100,7 @@ Namespace Felica_Nfc_Read
         Public Function FeliCaLibNfcStartDevAccess(ByVal target_number As UInteger) As Boolean
             If mCard Is Nothing Then Return Fail(3)
             mAccess = True
+            Post(mEnableMsg, IntPtr.Zero)
             Return True
         End Function
 
