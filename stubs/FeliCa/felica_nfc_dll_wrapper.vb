@@ -1,4 +1,4 @@
-' Stands in for felica_nfc_dll_wrapper, the NFC reader library: one reader holding the card the FELICA_CARD environment variable names.
+' Stands in for felica_nfc_dll_wrapper, the NFC reader library: one reader holding the card the FELICA_CARD environment variable names; it tells the poll window of the card as the library does, by its registered messages.
 Option Strict On
 Imports System.Collections.Generic
 Imports System.Reflection
@@ -9,6 +9,7 @@ Namespace Felica_Nfc_Read
     ''' <summary>
     ''' FELICA_CARD = "IDm,PMm,block0,block1,..." in hex (16 bytes a block) for a FeliCa card, or just "UID"
     ''' for a Mifare card. Unset, the reader holds no card. All instances share the one reader.
+    ''' Read/Write Without Encryption use block n of the list whatever the service code.
     ''' </summary>
     Public Class felica_nfc_dll_wrapper
         Private Shared mInit, mOpen, mPolling, mAccess As Boolean
@@ -73,12 +74,11 @@ Namespace Felica_Nfc_Read
         Public Function FeliCaLibNfcStartPollMode(ByVal target_device As UInteger) As Boolean
             If Not mOpen Then Return Fail(2)
             mTarget = target_device : mPolling = True
-            ' A card of a polled kind is found: DEVICE_INFO (target_device, then the device data at 4) goes with the find message.
+            ' A card of a polled kind is found: the find message carries DEVICE_INFO, target_device (2 NFC-F 212K, 1 NFC-A) and
+            ' at 4 the device data: NFC-F's NFCID2 (IDm) at 8 and Pad (PMm) at 16; NFC-A's NFCID1_size at 7 and NFCID1 (UID) at 8.
             Dim felica = mCard IsNot Nothing AndAlso mCard.Length > 1, kind = If(felica, 2UI, 1UI)
             If mCard Is Nothing OrElse (kind And mTarget) = 0 Then Return True
-            For i = 0 To 63
-                Marshal.WriteByte(mDevInfo, i, 0)
-            Next
+            Marshal.Copy(New Byte(63) {}, 0, mDevInfo, 64)
             Marshal.WriteInt32(mDevInfo, 0, CInt(kind))
             If felica Then
                 Marshal.Copy(Hex(mCard(0)), 0, mDevInfo + 12, 8)
@@ -100,6 +100,7 @@ Namespace Felica_Nfc_Read
         Public Function FeliCaLibNfcStartDevAccess(ByVal target_number As UInteger) As Boolean
             If mCard Is Nothing Then Return Fail(3)
             mAccess = True
+            ' The card is ready for commands.
             Post(mEnableMsg, IntPtr.Zero)
             Return True
         End Function
