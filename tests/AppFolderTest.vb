@@ -59,6 +59,8 @@ Public MustInherit Class AppFolderTest
     End Function
 
     Public Overridable Sub Dispose() Implements IDisposable.Dispose
+        ' The program may have made the folder its current directory (ChDir).
+        Directory.SetCurrentDirectory(Path.GetTempPath())
         Directory.Delete(mDir, True)
     End Sub
 
