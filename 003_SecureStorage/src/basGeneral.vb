@@ -28,6 +28,8 @@ Module basGeneral
 
             If MsgBox("旧CYLEBEXはインストール済みですか？", MsgBoxStyle.Question + MsgBoxStyle.YesNo, My.Application.Info.Title) = MsgBoxResult.Yes Then
                 frmConvert.ShowDialog()
+                ' The conversion rewrote the ini: read the settings again.
+                Call subGetSystemInfo()
             Else
                 sSection = "SYSTEMINFO"
                 sKey = "ConvertFlg"
