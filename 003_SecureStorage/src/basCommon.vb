@@ -813,9 +813,9 @@ lRunExe_Err:
         nodeList = xml.GetElementsByTagName("value")
         For Each node In nodeList
             If node.ParentNode.NodeType = XmlNodeType.Element AndAlso node.ParentNode.ParentNode.NodeType = XmlNodeType.Element Then
-                ' The parent's markup must contain the tag literally, so a key written with
-                ' attributes, such as <key a="1">, does not match. The last matching value wins.
-                If node.ParentNode.OuterXml.IndexOf("<" & stIname & ">") >= 0 Then
+                ' The parent's markup must hold name="key", as a <setting> of the settings
+                ' layout does. The last matching value wins.
+                If node.ParentNode.OuterXml.IndexOf("name=""" & stIname & """") >= 0 Then
                     If node.ParentNode.ParentNode.Name = stSname Then
                         strRetVal = node.InnerText
                     End If
@@ -838,7 +838,7 @@ lRunExe_Err:
         nodeList = xml.GetElementsByTagName("value")
         For Each node In nodeList
             If node.ParentNode.NodeType = XmlNodeType.Element AndAlso node.ParentNode.ParentNode.NodeType = XmlNodeType.Element Then
-                If node.ParentNode.OuterXml.IndexOf("<" & stLname & ">") >= 0 Then
+                If node.ParentNode.OuterXml.IndexOf("name=""" & stLname & """") >= 0 Then
                     If node.ParentNode.ParentNode.Name = stSname Then
                         ' Every match is changed, not only the first.
                         node.InnerText = stBuf

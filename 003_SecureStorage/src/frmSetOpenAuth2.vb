@@ -398,7 +398,7 @@ ErrorPro:
         Select Case tSysInfo.DataType
             Case 0, 2
                 'Mifareの場合
-                userCodeLen = gfLenBB(dgv.Item(0, 0).Value)
+                userCodeLen = gfLenBB(dgv.Item(0, 0).Value) / 2
 
             Case Else
                 'SSFCの場合

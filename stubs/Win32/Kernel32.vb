@@ -57,7 +57,7 @@ Module Kernel32
     Private ReadOnly Procs As New Dictionary(Of Integer, Process)
     Private NextHandle As Integer = 4
 
-    ''' <summary>Starts the program named first in lpCommandLine (a .exe runs through mono off Windows) with the rest as arguments, in the current directory.</summary>
+    ''' <summary>Starts the program named first in lpCommandLine (a .exe runs through mono off Windows, the arguments' backslashes kept as Windows keeps them) with the rest as arguments, in the current directory.</summary>
     Public Function CreateProcess(ByVal lpApplicationName As String, ByVal lpCommandLine As String, ByRef lpProcessAttributes As SECURITY_ATTRIBUTES, ByRef lpThreadAttributes As SECURITY_ATTRIBUTES,
             ByVal bInheritHandles As Integer, ByVal dwCreationFlags As Integer, ByVal lpEnvironment As String,
             ByVal lpCurrentDriectory As String, ByRef lpStartupInfo As STARTUPINFO, ByRef lpProcessInformation As PROCESS_INFORMATION) As Integer
@@ -69,7 +69,7 @@ Module Kernel32
         exe = FixPath(exe)
         Dim psi As New ProcessStartInfo(exe, args) With {.UseShellExecute = False, .WorkingDirectory = If(lpCurrentDriectory, Environment.CurrentDirectory)}
         If Path.DirectorySeparatorChar = "/"c AndAlso exe.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) Then
-            psi.FileName = "mono" : psi.Arguments = """" & exe & """ " & args
+            psi.FileName = "mono" : psi.Arguments = """" & exe & """ " & args.Replace("\", "\\")
         End If
         Try
             Dim pr = Process.Start(psi)
