@@ -1112,11 +1112,6 @@ ERROR_EXIT:
 
         Try
 
-            'キャンセルボタンがクリックされた時の処理
-            If sRet Is Environ(255) Then
-                Exit Sub
-            End If
-
             '存在チェック
             If sRet <> "" Then
                 '扉番号は数値のみ受け付ける
