@@ -209,6 +209,8 @@ Public Class DatabaseJobsTests
         Assert.Equal(If(update, "開錠権限を更新しますか？", "開錠権限が変更されていますが、キャンセルしてもよろしいですか？"), texts.First())
         Assert.Equal(doorUser, Query("SELECT * FROM DOORUSER ORDER BY DOORNO, USERSID"))
         Assert.Equal(If(update, "1：Front/2：Back", "2：Back"), main.dgv_UI(3, 1).Value)
+        Assert.Single(texts)
+        Assert.True(main.Enabled)
     End Sub
 
     ' ---- Doors tab ----
@@ -280,6 +282,8 @@ Public Class DatabaseJobsTests
         Assert.Equal(If(update, "開錠権限を更新しますか？", "開錠権限が変更されていますが、キャンセルしてもよろしいですか？"), texts.First())
         Assert.Equal(doorUser, Query("SELECT * FROM DOORUSER ORDER BY DOORNO, USERSID"))
         Assert.Equal(If(update, "0123456789ABCDEF/0011223344556677", "0123456789ABCDEF"), main.dgv_DI(4, 0).Value)
+        Assert.Single(texts)
+        Assert.True(main.Enabled)
     End Sub
 
     <Theory>

@@ -196,7 +196,9 @@ Public Class frmSetOpenAuth
 
             Call subOutputLog("ユーザー情報：開錠権限を更新しました。", 0)
 
-            Me.Dispose()
+            ' Saved: closing asks nothing (under Mono, only a close re-enables the owner window).
+            colorChange = False
+            Me.Close()
         End If
 
         Exit Sub

@@ -277,7 +277,9 @@ Public Class frmSetOpenAuth2
             '--ログ出力
             subOutputLog("扉情報：開錠権限を更新しました。", 0)
 
-            Me.Dispose()
+            ' Saved: closing asks nothing (under Mono, only a close re-enables the owner window).
+            colorChange = False
+            Me.Close()
 
         End If
 
