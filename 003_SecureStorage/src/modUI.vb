@@ -19,11 +19,10 @@ Module modUI
     End Enum
 
     ''' <summary>
-    ''' subOutputLogの出力レベル
+    ''' subOutputLogの出力レベル（0 正常、1 異常）
     ''' </summary>
     Public Enum LogMode As Short
         lgSuccesso = 0  ' 正常
-        lgError = 1     ' 異常
     End Enum
 
     Public Sub subInit_UI(ByVal frm As frmMain)
