@@ -16,12 +16,14 @@ Public MustInherit Class AppFolderTest
 
     Protected ReadOnly mDir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName()) & Path.DirectorySeparatorChar
 
+    ''' <summary>The folder of SecureStorageSuite.sln.</summary>
+    Protected ReadOnly mRoot As String = AppDomain.CurrentDomain.BaseDirectory
+
     Protected Sub New()
-        Dim src As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until File.Exists(Path.Combine(src, "SecureStorageSuite.sln"))
-            src = Path.GetDirectoryName(src.TrimEnd(Path.DirectorySeparatorChar))
+        Do Until File.Exists(Path.Combine(mRoot, "SecureStorageSuite.sln"))
+            mRoot = Path.GetDirectoryName(mRoot.TrimEnd(Path.DirectorySeparatorChar))
         Loop
-        src = Path.Combine(src, "003_SecureStorage", "src")
+        Dim src As String = Path.Combine(mRoot, "003_SecureStorage", "src")
         Directory.CreateDirectory(mDir & "Secu2")
         File.Copy(Path.Combine(src, "SecureStorage.ini"), mDir & "SecureStorage.ini")
         Sql(".read '" & Path.Combine(src, "SecureStorage.sql") & "'")
@@ -32,33 +34,86 @@ Public MustInherit Class AppFolderTest
         tSysInfo.LogPtnCnt = 2
         tSysInfo.LogPtn = {New LOGDISP With {.STime = "06:00", .ETime = "22:00", .Color = "&H000000"},
                            New LOGDISP With {.STime = "22:00", .ETime = "06:00", .Color = "&HFF0000"}}
+        tSysInfo.DataType = 0
+        tSysInfo.SSFCFlg = 0
         iAuth = 0   ' an administrator: all tabs usable
     End Sub
 
     Protected Sub Sql(ByVal command As String)
-        Process.Start(New ProcessStartInfo("sqlite3", """" & mDir & "SecureStorage.mdb"" """ & command & """") With {.UseShellExecute = False}).WaitForExit()
+        Query(command)
     End Sub
 
-    ''' <summary>Clicks the button; a message box it shows is closed, and its text returned (Nothing if none).</summary>
-    Protected Function ClickAndCloseMessage(ByVal button As Button) As String
-        Dim text As String = Nothing
-        Using t As New Timer With {.Interval = 100}
+    ''' <summary>sqlite3's output for the SQL on the given database file (the application's by default), its lines joined by ";".</summary>
+    Protected Function Query(ByVal sql As String, Optional ByVal db As String = Nothing) As String
+        Using p = Process.Start(New ProcessStartInfo("sqlite3", """" & If(db, mDir & "SecureStorage.mdb") & """ """ & sql & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim s = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return s.Trim().Replace(vbLf, ";")
+        End Using
+    End Function
+
+    Private ReadOnly mMains As New List(Of frmMain)
+
+    ''' <summary>
+    ''' The main window as frmLogin opens it after a login, on the given tab (a button on a hidden tab ignores
+    ''' PerformClick); disposed with the folder.
+    ''' </summary>
+    Protected Function NewMain(Optional ByVal tab As Integer = 0) As frmMain
+        Dim main As New frmMain
+        mMains.Add(main)
+        main.Show()
+        main.tabControl.SelectedIndex = tab
+        Return main
+    End Function
+
+    ''' <summary>
+    ''' Runs act; each message box it shows is answered with its first button (OK or Yes) and its text kept.
+    ''' Any other form it opens is handed once to onDialog, if given.
+    ''' </summary>
+    Protected Function Answer(ByVal act As Action, Optional ByVal onDialog As Action(Of Form) = Nothing) As List(Of String)
+        Dim texts As New List(Of String), seen As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form)())
+        Dim field = Function(f As Form, name As String) f.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
+        Using t As New Timer With {.Interval = 50}
             AddHandler t.Tick, Sub()
                                    For Each f As Form In Application.OpenForms
+                                       If Not f.Visible OrElse Not seen.Add(f) Then Continue For
                                        If f.GetType().Name = "MessageBoxForm" Then
-                                           text = CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
-                                           f.Close()
-                                           Exit For
+                                           texts.Add(CStr(field(f, "msgbox_text")))
+                                           CType(field(f, "buttons"), Button())(0).PerformClick()
+                                       ElseIf onDialog IsNot Nothing Then
+                                           f.BeginInvoke(Sub() onDialog(f))
                                        End If
+                                       Exit For
                                    Next
                                End Sub
             t.Start()
-            button.PerformClick()
+            act()
         End Using
-        Return text
+        Return texts
+    End Function
+
+    Protected Function Answer(ByVal button As Button, Optional ByVal onDialog As Action(Of Form) = Nothing) As List(Of String)
+        Return Answer(AddressOf button.PerformClick, onDialog)
+    End Function
+
+    ''' <summary>A click on a grid cell, as the grid reports it (CellContentClick, or CellClick).</summary>
+    Protected Shared Sub ClickCell(ByVal grid As DataGridView, ByVal col As Integer, ByVal row As Integer, Optional ByVal content As Boolean = True)
+        GetType(DataGridView).GetMethod(If(content, "OnCellContentClick", "OnCellClick"), BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(col, row)})
+    End Sub
+
+    ''' <summary>Types text into an input box or file dialog and accepts it.</summary>
+    Protected Shared Sub Enter(ByVal f As Form, ByVal text As String)
+        Dim box = Descendants(f).First(Function(c) TypeOf c Is TextBox OrElse (TypeOf c Is ComboBox AndAlso DirectCast(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown))
+        box.Text = text
+        DirectCast(f.AcceptButton, Button).PerformClick()
+    End Sub
+
+    Private Shared Function Descendants(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Descendants(x)))
     End Function
 
     Public Overridable Sub Dispose() Implements IDisposable.Dispose
+        mMains.ForEach(Sub(f) f.Dispose())
         ' The program may have made the folder its current directory (ChDir).
         Directory.SetCurrentDirectory(Path.GetTempPath())
         Directory.Delete(mDir, True)

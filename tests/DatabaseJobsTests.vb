@@ -9,82 +9,21 @@ Imports SecureStorage
 ''' </summary>
 Public Class DatabaseJobsTests
     Inherits AppFolderTest
-    Implements IDisposable
 
     Private ReadOnly main As frmMain
 
     Public Sub New()
-        tSysInfo.DataType = 0 : tSysInfo.SSFCFlg = 0 : iAuth = 0
         Sql("INSERT INTO DOORS (DOORNO, NOTES) VALUES (1, 'Front'), (2, 'Back');" &
             "INSERT INTO USERS (IDM, EMPCD, EMPNM, VALIDFLG, CERTFLG) VALUES ('0123456789ABCDEF', 'E001', 'Tanaka', 0, 0), ('0011223344556677', 'E002', 'Sato', 0, 0);" &
             "INSERT INTO DOORUSER VALUES (1, 1), (2, 1), (2, 2);" &
             "INSERT INTO OPENHISTWORK (HISTTIME, STATUS, IDM, DOORNO, EMPNM, HISTGETTIME, LATESTFLG) VALUES " &
             "('2024/05/01 08:15:00', '開錠', '0123456789ABCDEF', 1, 'Tanaka', '2024/05/02 13:00:00', 0), ('2024/05/01 23:30:00', '施錠', '0123456789ABCDEF', 1, 'Tanaka', '2024/05/02 13:00:00', 1)," &
             "('2024/05/02 03:00:00', '開錠', '0011223344556677', 2, 'Sato', '2024/05/02 13:05:00', 0), ('2024/05/02 12:00:00', '開錠', '0011223344556677', 2, 'Sato', '2024/05/02 13:05:00', 1)")
-        ' As frmLogin opens it after a login.
-        main = New frmMain
-        main.Show()
+        main = NewMain()
     End Sub
-
-    Public Shadows Sub Dispose() Implements IDisposable.Dispose
-        main.Dispose()
-        MyBase.Dispose()
-    End Sub
-
-    ''' <summary>
-    ''' Runs act; each message box it shows is answered OK and its text kept. Any other dialog is
-    ''' handed once to onDialog.
-    ''' </summary>
-    Private Function Answer(ByVal act As Action, Optional ByVal onDialog As Action(Of Form) = Nothing) As List(Of String)
-        Dim texts As New List(Of String), seen As New HashSet(Of Form)
-        Using t As New Timer With {.Interval = 50}
-            AddHandler t.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms
-                                       If TypeOf f Is frmMain OrElse Not f.Visible OrElse Not seen.Add(f) Then Continue For
-                                       If f.GetType().Name = "MessageBoxForm" Then
-                                           texts.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-                                           f.DialogResult = DialogResult.OK
-                                       Else
-                                           f.BeginInvoke(Sub() onDialog(f))
-                                       End If
-                                       Exit For
-                                   Next
-                               End Sub
-            t.Start()
-            act()
-        End Using
-        Return texts
-    End Function
-
-    Private Function Answer(ByVal button As Button) As List(Of String)
-        Return Answer(AddressOf button.PerformClick)
-    End Function
-
-    ''' <summary>A click on a grid cell, as the grid reports it (CellClick or CellContentClick).</summary>
-    Private Shared Sub Click(ByVal grid As DataGridView, ByVal col As Integer, ByVal row As Integer, Optional ByVal content As Boolean = False)
-        GetType(DataGridView).GetMethod(If(content, "OnCellContentClick", "OnCellClick"), BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(col, row)})
-    End Sub
-
-    ''' <summary>Types text into an input box or file dialog and accepts it.</summary>
-    Private Shared Sub Enter(ByVal f As Form, ByVal text As String)
-        Dim box = Descendants(f).First(Function(c) TypeOf c Is TextBox OrElse (TypeOf c Is ComboBox AndAlso DirectCast(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown))
-        box.Text = text
-        DirectCast(f.AcceptButton, Button).PerformClick()
-    End Sub
-
-    Private Shared Function Descendants(ByVal c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Descendants(x)))
-    End Function
 
     Private Function Rows(ByVal grid As DataGridView, ByVal col As Integer) As String()
         Return Enumerable.Range(0, grid.RowCount).Select(Function(r) CStr(grid(col, r).Value)).Where(Function(v) v <> "").ToArray()
-    End Function
-
-    Private Function Query(ByVal sql As String) As String
-        Dim p = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("sqlite3", """" & mDir & "SecureStorage.mdb"" """ & sql & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim s = p.StandardOutput.ReadToEnd()
-        p.WaitForExit()
-        Return s.Trim().Replace(vbLf, ";")
     End Function
 
     ''' <summary>What Ctrl+Shift+right-click on the settings tab's small panel toggles, then the door tab.</summary>
@@ -187,7 +126,7 @@ Public Class DatabaseJobsTests
     Public Sub UserDeleteTakesItsDoorsWithIt()
         main.tabControl.SelectedIndex = 1
         main.btnSearch_UI.PerformClick()
-        Dim texts = Answer(Sub() Click(main.dgv_UI, 0, 0, True))
+        Dim texts = Answer(Sub() ClickCell(main.dgv_UI, 0, 0))
         Assert.Equal("IDm：0123456789ABCDEFを削除しました。", texts.Last())
         Assert.Equal("0011223344556677", Query("SELECT IDM FROM USERS"))
         Assert.Equal("2|2", Query("SELECT * FROM DOORUSER"))
@@ -200,10 +139,10 @@ Public Class DatabaseJobsTests
     Public Sub UserDoorsAreSetInFrmSetOpenAuth(ByVal update As Boolean, ByVal doorUser As String)
         main.tabControl.SelectedIndex = 1
         main.btnSearch_UI.PerformClick()
-        Dim texts = Answer(Sub() Click(main.dgv_UI, 4, 1, True),
+        Dim texts = Answer(Sub() ClickCell(main.dgv_UI, 4, 1),
                            Sub(f)
                                Dim d = DirectCast(f, frmSetOpenAuth)
-                               Click(d.dgv, 1, 0)
+                               ClickCell(d.dgv, 1, 0, False)
                                If update Then d.btnUpd.PerformClick() Else d.btnExit.PerformClick()
                            End Sub)
         Assert.Equal(If(update, "開錠権限を更新しますか？", "開錠権限が変更されていますが、キャンセルしてもよろしいですか？"), texts.First())
@@ -261,7 +200,7 @@ Public Class DatabaseJobsTests
     Public Sub DoorDeleteTakesItsUsersWithIt()
         main.tabControl.SelectedIndex = 2
         main.btnSearch_DI.PerformClick()
-        Assert.Equal("扉情報を削除しました。", Answer(Sub() Click(main.dgv_DI, 0, 1, True)).Last())
+        Assert.Equal("扉情報を削除しました。", Answer(Sub() ClickCell(main.dgv_DI, 0, 1)).Last())
         Assert.Equal("1", Query("SELECT DOORNO FROM DOORS"))
         Assert.Equal("1|1", Query("SELECT * FROM DOORUSER"))
         Assert.Equal({"1"}, Rows(main.dgv_DI, 1))
@@ -273,10 +212,10 @@ Public Class DatabaseJobsTests
     Public Sub DoorUsersAreSetInFrmSetOpenAuth2(ByVal update As Boolean, ByVal doorUser As String)
         main.tabControl.SelectedIndex = 2
         main.btnSearch_DI.PerformClick()
-        Dim texts = Answer(Sub() Click(main.dgv_DI, 5, 0, True),
+        Dim texts = Answer(Sub() ClickCell(main.dgv_DI, 5, 0),
                            Sub(f)
                                Dim d = DirectCast(f, frmSetOpenAuth2)
-                               Click(d.dgv, 2, 1)
+                               ClickCell(d.dgv, 2, 1, False)
                                If update Then d.btnUpd.PerformClick() Else d.btnExit.PerformClick()
                            End Sub)
         Assert.Equal(If(update, "開錠権限を更新しますか？", "開錠権限が変更されていますが、キャンセルしてもよろしいですか？"), texts.First())
@@ -292,7 +231,7 @@ Public Class DatabaseJobsTests
     Public Sub DoorUserCsvIsExported(ByVal doorNo As String, ByVal lines As String)
         ShowCsvButtons()
         Dim inputs As New Queue(Of String)({doorNo, mDir & "out.csv"})
-        Dim texts = Answer(AddressOf main.btnOutputCsv_DI.PerformClick, Sub(f) Enter(f, inputs.Dequeue()))
+        Dim texts = Answer(main.btnOutputCsv_DI, Sub(f) Enter(f, inputs.Dequeue()))
         Assert.Equal({"CSV書き出しが完了しました。"}, texts.ToArray())
         Assert.Equal(lines, String.Join("|", File.ReadAllLines(mDir & "out.csv")))
     End Sub
@@ -305,7 +244,7 @@ Public Class DatabaseJobsTests
     Public Sub DoorUserCsvIsImported(ByVal lines As String, ByVal message As String, ByVal doorUser As String)
         ShowCsvButtons()
         File.WriteAllLines(mDir & "in.csv", lines.Split("|"c))
-        Dim texts = Answer(AddressOf main.btnInputCsv_DI.PerformClick, Sub(f) Enter(f, mDir & "in.csv"))
+        Dim texts = Answer(main.btnInputCsv_DI, Sub(f) Enter(f, mDir & "in.csv"))
         Assert.Equal(message, texts.First())
         Assert.Equal(doorUser, Query("SELECT * FROM DOORUSER ORDER BY DOORNO, USERSID"))
     End Sub

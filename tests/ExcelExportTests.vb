@@ -1,6 +1,3 @@
-Imports System.Diagnostics
-Imports System.Linq
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports SecureStorage
 
@@ -19,40 +16,19 @@ Public Class ExcelExportTests
             "INSERT INTO USERS (IDM,EMPCD,EMPNM,EMPKN,VALIDFLG,VALIDTERM,CERTFLG,NOTES) VALUES ('01AB','0001','山田','ヤマダ',0,'2025/12/31',0,'備考'),('02CD','0002','鈴木','スズキ',1,'2024/12/31',1,'');" &
             "INSERT INTO DOORUSER VALUES (1,1),(2,1),(1,2);" &
             "INSERT INTO OPENHISTWORK VALUES ('2024/05/03 09:15:00','開錠','01AB',1,'山田','2024/05/04 08:00:00','利用者',1),('2024/05/03 12:00:00','開錠','02CD',2,'鈴木','2024/05/04 08:00:00','利用者',0),('2024/05/03 18:40:30','施錠','01AB',2,'山田','2024/05/04 08:00:00','利用者',0)")
-        mFrm = New frmMain
-        mFrm.Show()
+        mFrm = NewMain()
     End Sub
 
     ' The R/W type texts of door types 0 and 1.
     Private ReadOnly T0 As String = stGetDoorTypeCodeData("0"), T1 As String = stGetDoorTypeCodeData("1")
 
     ''' <summary>Clicks search, then the Excel button: the save dialog gets the file name, the completion message is
-    ''' closed. Returns the file's lines.</summary>
+    ''' answered. Returns the file's lines.</summary>
     Private Function Export(ByVal tab As Integer, ByVal search As Button, ByVal excel As Button) As String()
-        Dim file As String = mDir & "out.xls", text As String = Nothing
+        Dim file As String = mDir & "out.xls"
         mFrm.tabControl.SelectedIndex = tab
         search.PerformClick()
-        Using t As New Timer With {.Interval = 100}
-            AddHandler t.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                                       If f.GetType().Name = "MessageBoxForm" Then
-                                           text = CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
-                                           f.Close()
-                                       ElseIf f.GetType().Name = "DialogForm" Then
-                                           Dim all As New List(Of Control) From {f}, i As Integer = 0
-                                           Do While i < all.Count
-                                               all.AddRange(all(i).Controls.Cast(Of Control)())
-                                               i += 1
-                                           Loop
-                                           all.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-                                           CType(f.AcceptButton, Button).PerformClick()
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            excel.PerformClick()
-        End Using
-        Assert.Equal("Excel書き出しが完了しました。", text)
+        Assert.Equal({"Excel書き出しが完了しました。"}, Answer(excel, Sub(f) Enter(f, file)))
         Return IO.File.ReadAllLines(file)
     End Function
 
@@ -82,11 +58,6 @@ Public Class ExcelExportTests
                       "1,正面,C01,B1,S1,L1," & T0 & ",2024/05/01 10:00:00,01AB,0001,山田,ヤマダ,有効,2025/12/31,有効,備考",
                       "1,正面,C01,B1,S1,L1," & T0 & ",2024/05/01 10:00:00,02CD,0002,鈴木,スズキ,無効,2024/12/31,無効,",
                       "2,""裏口, 倉庫"",C01,B2,S2,L2," & T1 & ",2024/05/02 11:00:00,01AB,0001,山田,ヤマダ,有効,2025/12/31,有効,備考"}, lines)
-    End Sub
-
-    Public Overrides Sub Dispose()
-        mFrm.Dispose()
-        MyBase.Dispose()
     End Sub
 
 End Class

@@ -1,6 +1,5 @@
 Imports System.Diagnostics
 Imports System.Linq
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports SecureStorage
 
@@ -28,14 +27,8 @@ Public Class LockerJobsTests
         Sql("INSERT INTO USERS (IDM, EMPNM, VALIDFLG, CERTFLG) VALUES ('" & Yamada & "', '山田太郎', 0, 0), ('" & Sato & "', '佐藤花子', 0, 0), ('" & Suzuki & "', '鈴木一郎', 0, 0);" &
             "INSERT INTO DOORS (DOORNO, DOORTYPE, BOARDNO, NOTES) VALUES (1, 1, NULL, '正面'), (3, 1, 'SN9999', '側面')")
         tSysInfo.MaxRetryCnt = 3
-        tSysInfo.DataType = 0
-        tSysInfo.SSFCFlg = 0
-        Dim root As String = mBin
-        Do Until File.Exists(Path.Combine(root, "SecureStorageSuite.sln"))
-            root = Path.GetDirectoryName(root.TrimEnd("/"c))
-        Loop
         ' E_Locker, started by the CreateProcess stand-in, inherits it
-        Environment.SetEnvironmentVariable("LD_PRELOAD", Path.Combine(root, "stubs", "native", "libmonohelper.so"))
+        Environment.SetEnvironmentVariable("LD_PRELOAD", Path.Combine(mRoot, "stubs", "native", "libmonohelper.so"))
     End Sub
 
     Private ReadOnly Property StateFile As String
@@ -52,57 +45,17 @@ Public Class LockerJobsTests
         Next
     End Sub
 
-    Private Function Query(ByVal command As String) As String
-        Using p As Process = Process.Start(New ProcessStartInfo("sqlite3", """" & mDir & "SecureStorage.mdb"" """ & command & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Dim s As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return s.Trim().Replace(vbLf, ";")
-        End Using
-    End Function
-
-    ''' <summary>Clicks the button; each message box it shows is answered with its first button (OK or Yes). Returns their texts.</summary>
-    Private Function ClickAndAnswer(ByVal button As Button) As List(Of String)
-        Dim texts As New List(Of String), last As Form = Nothing
-        Dim field = Function(f As Form, name As String) f.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
-        Using t As New Timer With {.Interval = 100}
-            AddHandler t.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms
-                                       If f.GetType().Name = "MessageBoxForm" AndAlso f IsNot last Then
-                                           last = f
-                                           texts.Add(CStr(field(f, "msgbox_text")))
-                                           CType(field(f, "buttons"), Button())(0).PerformClick()
-                                           Exit For
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            button.PerformClick()
-        End Using
-        Return texts
-    End Function
-
-    Private Function NewMain() As frmMain
-        iAuth = 0
-        Dim main As New frmMain
-        main.Show()
-        Return main
-    End Function
-
     <Fact>
     Public Sub HistoryFromLockerFillsTheBoardNumberAndImportsTheLogWithNames()
         StartLocker()
         Dim main As frmMain = NewMain()
-        Try
-            main.cmbDoorNo_HI.SelectedIndex = 1
-            Assert.Equal(1, ClickAndAnswer(main.btnGetHistFromLocker_HI).Count)
-            Assert.Equal("1|SN0001|12AB", Query("SELECT DOORTYPE, BOARDNO, COMPANYCODE FROM DOORS WHERE DOORNO=1"))
-            Assert.Equal("2024/01/02 03:04:05|" & Yamada & "|山田太郎|1;2024/02/03 23:05:06|" & Sato & "|佐藤花子|1",
-                         Query("SELECT HISTTIME, IDM, EMPNM, LATESTFLG FROM OPENHISTWORK WHERE DOORNO=1 ORDER BY HISTTIME"))
-            Assert.Equal(2, main.dgv_HI.RowCount)
-            Assert.Equal({"山田太郎", "佐藤花子"}, {CStr(main.dgv_HI(4, 0).Value), CStr(main.dgv_HI(4, 1).Value)})
-        Finally
-            main.Dispose()
-        End Try
+        main.cmbDoorNo_HI.SelectedIndex = 1
+        Assert.Equal(1, Answer(main.btnGetHistFromLocker_HI).Count)
+        Assert.Equal("1|SN0001|12AB", Query("SELECT DOORTYPE, BOARDNO, COMPANYCODE FROM DOORS WHERE DOORNO=1"))
+        Assert.Equal("2024/01/02 03:04:05|" & Yamada & "|山田太郎|1;2024/02/03 23:05:06|" & Sato & "|佐藤花子|1",
+                     Query("SELECT HISTTIME, IDM, EMPNM, LATESTFLG FROM OPENHISTWORK WHERE DOORNO=1 ORDER BY HISTTIME"))
+        Assert.Equal(2, main.dgv_HI.RowCount)
+        Assert.Equal({"山田太郎", "佐藤花子"}, {CStr(main.dgv_HI(4, 0).Value), CStr(main.dgv_HI(4, 1).Value)})
     End Sub
 
     ''' <summary>The locker first holds Yamada's and an unknown ID; the door permits Yamada and Suzuki.</summary>
@@ -118,12 +71,12 @@ Public Class LockerJobsTests
             auth.setSelectedIndex(0)
             auth.setFrm(main)
             auth.Show()
-            Assert.Equal({"情報読み取りを行いますか？", "情報読み取りが完了しました。"}, ClickAndAnswer(auth.btnRwRead))
+            Assert.Equal({"情報読み取りを行いますか？", "情報読み取りが完了しました。"}, Answer(auth.btnRwRead))
             Assert.Equal(4, auth.dgv.RowCount)
             Assert.Equal({"あり", "", "", "あり"}, Enumerable.Range(0, 4).Select(Function(r) CStr(auth.dgv(4, r).Value)).ToArray())
             Assert.Equal("9999888877776666", CStr(auth.dgv(0, 3).Value))
 
-            Assert.Equal({"情報書き込みを行いますか？", "情報書き込みが完了しました。"}, ClickAndAnswer(auth.btnRwWrite))
+            Assert.Equal({"情報書き込みを行いますか？", "情報書き込みが完了しました。"}, Answer(auth.btnRwWrite))
             Assert.Equal({"id=" & Yamada & "0000000000000000,8,0", "id=" & Suzuki & "0000000000000000,8,0"},
                          Array.FindAll(File.ReadAllLines(StateFile), Function(s) s.StartsWith("id=")))
         Finally
@@ -138,41 +91,33 @@ Public Class LockerJobsTests
         StartLocker()
         Sql("UPDATE DOORS SET BOARDNO='SN0001' WHERE DOORNO=1")
         Dim main As frmMain = NewMain()
-        Try
-            Dim target As Date = Today.AddDays(2).AddHours(12)
-            main.tabControl.SelectedIndex = 3
-            main.dgv_TS.CurrentCell = main.dgv_TS(0, 0)
-            main.rbtnSelectTime1_TS.Checked = True
-            main.txtDate_TS.Text = target.ToString("yyyy/MM/dd")
-            main.txtTime_TS.Text = "12:00:00"
-            Assert.Equal("時刻設定が完了しました。", ClickAndAnswer(main.btnSetting_TS).Last())
-            Dim shift As Double = (target - Now).TotalSeconds
-            Dim clock As String = Array.Find(File.ReadAllLines(StateFile), Function(s) s.StartsWith("clock="))
-            Assert.InRange(CLng(clock.Substring(6)), shift - 3, shift + 3)
-            Dim corrected As Date = Date.Parse(Query("SELECT HISTTIME FROM OPENHISTWORK WHERE IDM='" & Yamada & "' AND LATESTFLG=1"))
-            Assert.InRange((corrected - New Date(2024, 1, 2, 3, 4, 5)).TotalSeconds, 90 + shift - 3, 90 + shift + 3)
-            Assert.Equal(target.ToString("yyyy/MM/dd HH:mm:ss"), Query("SELECT SYNCTIME FROM DOORS WHERE DOORNO=1"))
-            Assert.Equal(target, CDate(main.dgv_TS(4, 0).Value))
-        Finally
-            main.Dispose()
-        End Try
+        Dim target As Date = Today.AddDays(2).AddHours(12)
+        main.tabControl.SelectedIndex = 3
+        main.dgv_TS.CurrentCell = main.dgv_TS(0, 0)
+        main.rbtnSelectTime1_TS.Checked = True
+        main.txtDate_TS.Text = target.ToString("yyyy/MM/dd")
+        main.txtTime_TS.Text = "12:00:00"
+        Assert.Equal("時刻設定が完了しました。", Answer(main.btnSetting_TS).Last())
+        Dim shift As Double = (target - Now).TotalSeconds
+        Dim clock As String = Array.Find(File.ReadAllLines(StateFile), Function(s) s.StartsWith("clock="))
+        Assert.InRange(CLng(clock.Substring(6)), shift - 3, shift + 3)
+        Dim corrected As Date = Date.Parse(Query("SELECT HISTTIME FROM OPENHISTWORK WHERE IDM='" & Yamada & "' AND LATESTFLG=1"))
+        Assert.InRange((corrected - New Date(2024, 1, 2, 3, 4, 5)).TotalSeconds, 90 + shift - 3, 90 + shift + 3)
+        Assert.Equal(target.ToString("yyyy/MM/dd HH:mm:ss"), Query("SELECT SYNCTIME FROM DOORS WHERE DOORNO=1"))
+        Assert.Equal(target, CDate(main.dgv_TS(4, 0).Value))
     End Sub
 
     <Fact>
     Public Sub PortsAreReadFromAndWrittenToELockersSettings()
         Dim main As frmMain = NewMain()
-        Try
-            Assert.Equal("COM1", main.cmbUsbPort.Text)
-            main.cmbUsbPort.SelectedIndex = 3
-            main.cmbInfraredPort.SelectedIndex = 2
-            Assert.Equal("ポートの設定を変更しました。", ClickAndAnswer(main.btnUpdPort).Last())
-            Dim config As New Xml.XmlDocument
-            config.Load(mDir & "Secu2/E_Locker.exe.config")
-            Assert.Equal("COM3", config.SelectSingleNode("//setting[@name='SerialPortName']/value").InnerText)
-            Assert.Equal("1", stGetIni("COMM", "PORT", mDir & "Secu1/E_Locker.ini", ""))
-        Finally
-            main.Dispose()
-        End Try
+        Assert.Equal("COM1", main.cmbUsbPort.Text)
+        main.cmbUsbPort.SelectedIndex = 3
+        main.cmbInfraredPort.SelectedIndex = 2
+        Assert.Equal("ポートの設定を変更しました。", Answer(main.btnUpdPort).Last())
+        Dim config As New Xml.XmlDocument
+        config.Load(mDir & "Secu2/E_Locker.exe.config")
+        Assert.Equal("COM3", config.SelectSingleNode("//setting[@name='SerialPortName']/value").InnerText)
+        Assert.Equal("1", stGetIni("COMM", "PORT", mDir & "Secu1/E_Locker.ini", ""))
     End Sub
 
     ''' <summary>
@@ -182,22 +127,18 @@ Public Class LockerJobsTests
     <Fact>
     Public Sub LockerErrorsShowTheirMessagesAndImportNothing()
         Dim main As frmMain = NewMain()
-        Try
-            main.cmbDoorNo_HI.SelectedIndex = 1
-            tSysInfo.MaxRetryCnt = 2
-            Assert.EndsWith("ErrNo=19", ClickAndAnswer(main.btnGetHistFromLocker_HI).Last())
-            Assert.Equal(2, Array.FindAll(File.ReadAllLines(mDir & "SecureEvent.log"), Function(s) s.EndsWith("を起動しました。")).Length)
+        main.cmbDoorNo_HI.SelectedIndex = 1
+        tSysInfo.MaxRetryCnt = 2
+        Assert.EndsWith("ErrNo=19", Answer(main.btnGetHistFromLocker_HI).Last())
+        Assert.Equal(2, Array.FindAll(File.ReadAllLines(mDir & "SecureEvent.log"), Function(s) s.EndsWith("を起動しました。")).Length)
 
-            StartLocker()
-            main.cmbDoorNo_HI.SelectedIndex = 2
-            Dim texts As List(Of String) = ClickAndAnswer(main.btnGetHistFromLocker_HI)
-            Assert.Equal("基板番号が一致しません。", texts(1))
-            Assert.EndsWith("ErrNo=-1", texts(2))
-            Assert.Equal("1|SN9999|", Query("SELECT DOORTYPE, BOARDNO, COMPANYCODE FROM DOORS WHERE DOORNO=3"))
-            Assert.Equal("0", Query("SELECT COUNT(*) FROM OPENHISTWORK"))
-        Finally
-            main.Dispose()
-        End Try
+        StartLocker()
+        main.cmbDoorNo_HI.SelectedIndex = 2
+        Dim texts As List(Of String) = Answer(main.btnGetHistFromLocker_HI)
+        Assert.Equal("基板番号が一致しません。", texts(1))
+        Assert.EndsWith("ErrNo=-1", texts(2))
+        Assert.Equal("1|SN9999|", Query("SELECT DOORTYPE, BOARDNO, COMPANYCODE FROM DOORS WHERE DOORNO=3"))
+        Assert.Equal("0", Query("SELECT COUNT(*) FROM OPENHISTWORK"))
     End Sub
 
     Private Sub DisposeLocker() Implements IDisposable.Dispose

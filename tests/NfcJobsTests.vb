@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports SecureStorage
 
@@ -7,7 +6,6 @@ Imports SecureStorage
 ''' </summary>
 Public Class NfcJobsTests
     Inherits AppFolderTest
-    Implements IDisposable
 
     Private Const IDm As String = "0123456789ABCDEF", PMm As String = "0120220427674EFF"
     ' A log-collection card up to its header's ID mode (block 0: 2 records, file type 0x0001, company 0x12AB), then
@@ -19,44 +17,19 @@ Public Class NfcJobsTests
     Private mMain As frmMain
 
     Public Sub New()
-        iAuth = 0
-        tSysInfo.DataType = 0
-        tSysInfo.SSFCFlg = 0
         ' What subGetSystemInfo sets from the shipped ini and the FelsLib.ini default.
         tSSFCInfo.Initialize()
         tSSFCInfo.SystemCode = {&H0, &H11}
         tSSFCInfo.ServiceCode = {&HB, &HFC}
         serviceCode_For_ReadFelica = {&H9, &H13}
         Sql("INSERT INTO DOORS (DOORNO, DOORTYPE, NOTES) VALUES (3, 0, '正面')")
-        mMain = New frmMain
-        mMain.Show()
+        mMain = NewMain()
     End Sub
 
     ''' <summary>Clicks the button with the card in the reader; each message box it shows is answered OK, and their texts returned.</summary>
     Private Function Click(ByVal button As Button, ByVal card As String) As List(Of String)
         Environment.SetEnvironmentVariable("FELICA_CARD", card)
-        Dim texts As New List(Of String)
-        Using t As New Timer With {.Interval = 100}
-            AddHandler t.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms
-                                       If f.GetType().Name = "MessageBoxForm" Then
-                                           texts.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-                                           f.DialogResult = DialogResult.OK
-                                           Exit For
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            button.PerformClick()
-        End Using
-        Return texts
-    End Function
-
-    Private Function Query(ByVal sql As String) As String
-        Dim p = Process.Start(New ProcessStartInfo("sqlite3", """" & mDir & "SecureStorage.mdb"" """ & sql & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim s = p.StandardOutput.ReadToEnd()
-        p.WaitForExit()
-        Return s.Trim()
+        Return Answer(button)
     End Function
 
     Private Sub SelectUserRow(ByVal dataType As Short)
@@ -120,7 +93,7 @@ Public Class NfcJobsTests
         Dim texts = Click(mMain.btnGetHistFromCard_HI, LogCard & idMode & LogCardRest & records)
         Assert.Single(texts)
         Assert.StartsWith("扉番号:　　　　　　[3：正面]", texts(0))
-        Assert.Equal("2024/01/02 03:04:06|開錠|" & id & "|3|山田|0000|1" & vbLf & "2024/01/02 03:05:00|施錠|" & id & "|3|山田|0000|1",
+        Assert.Equal("2024/01/02 03:04:06|開錠|" & id & "|3|山田|0000|1;2024/01/02 03:05:00|施錠|" & id & "|3|山田|0000|1",
                      Query("SELECT HISTTIME, STATUS, IDM, DOORNO, EMPNM, CARDCATEGORY, LATESTFLG FROM OPENHISTWORK ORDER BY HISTTIME"))
         Assert.Equal(2, mMain.dgv_HI.RowCount)
         Assert.Equal({"山田", "施錠"}, {mMain.dgv_HI(4, 1).Value, mMain.dgv_HI(5, 1).Value})
@@ -140,11 +113,6 @@ Public Class NfcJobsTests
         Assert.EndsWith(message, texts(1))
         Assert.Equal("0", Query("SELECT COUNT(*) FROM OPENHISTWORK"))
         Assert.Empty(Directory.GetFiles(mDir & "3"))
-    End Sub
-
-    Public Shadows Sub Dispose() Implements IDisposable.Dispose
-        mMain.Dispose()
-        MyBase.Dispose()
     End Sub
 
 End Class

@@ -17,7 +17,7 @@ Public Class SecureStorageTests
         login.Show()
         login.txtUserId.Text = id
         login.txtPassword.Text = pw
-        Assert.Null(ClickAndCloseMessage(login.btnLogin))
+        Assert.Empty(Answer(login.btnLogin))
         Dim main As frmMain = Application.OpenForms.OfType(Of frmMain)().Single()
         Try
             Assert.False(login.Visible)
@@ -38,7 +38,7 @@ Public Class SecureStorageTests
         login.Show()
         login.txtUserId.Text = id
         login.txtPassword.Text = pw
-        Assert.Equal(message, ClickAndCloseMessage(login.btnLogin))
+        Assert.Equal({message}, Answer(login.btnLogin))
         Assert.True(login.Visible)
         Assert.Empty(Application.OpenForms.OfType(Of frmMain)())
         login.Dispose()

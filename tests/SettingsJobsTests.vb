@@ -1,6 +1,4 @@
-Imports System.Diagnostics
 Imports System.Linq
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports SecureStorage
 
@@ -13,76 +11,28 @@ Public Class SettingsJobsTests
 
     Private ReadOnly mIni As String = mDir & "SecureStorage.ini"
 
-    Public Sub New()
-        ' An administrator's login, and the shipped ini's operation type and SSFC setting.
-        iAuth = 0
-        tSysInfo.DataType = 0
-        tSysInfo.SSFCFlg = 0
-    End Sub
-
-    ''' <summary>Runs the click; every message box it shows is answered OK, and their texts returned.</summary>
-    Private Function ClickOk(ByVal click As Action) As List(Of String)
-        Dim texts As New List(Of String), seen As New HashSet(Of Form)
-        Using t As New Timer With {.Interval = 100}
-            AddHandler t.Tick, Sub()
-                                   For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "MessageBoxForm" AndAlso seen.Add(x)).ToList()
-                                       texts.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-                                       f.DialogResult = DialogResult.OK
-                                   Next
-                               End Sub
-            t.Start()
-            click()
-        End Using
-        Return texts
-    End Function
-
-    ''' <summary>sqlite3's output for the SQL on the given database file (the application's by default).</summary>
-    Private Function Query(ByVal sql As String, Optional ByVal db As String = Nothing) As String
-        Dim psi As New ProcessStartInfo("sqlite3", """" & If(db, mDir & "SecureStorage.mdb") & """ """ & sql & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Using p = Process.Start(psi)
-            Dim s = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return s.TrimEnd()
-        End Using
-    End Function
-
-    ''' <summary>The main window on its Settings tab (a button on a hidden tab ignores PerformClick).</summary>
-    Private Function OpenMain() As frmMain
-        Dim main As New frmMain
-        main.Show()
-        main.tabControl.SelectedIndex = 4
-        Return main
-    End Function
-
-    ''' <summary>A click on a cell's button, as the grid raises it.</summary>
-    Private Sub ClickCell(ByVal grid As DataGridView, ByVal col As Integer, ByVal row As Integer)
-        GetType(DataGridView).GetMethod("OnCellContentClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(col, row)})
-    End Sub
-
     <Fact>
     Public Sub ClockTabListsEachLockerWithItsLastSyncTime()
-        Dim main = OpenMain()
+        Dim main = NewMain(4)
         Sql("INSERT INTO DOORS (DOORNO,DOORTYPE,BOARDNO,NOTES,SYNCTIME) VALUES (1,0,'B0001','1階','2024/03/05 14:07:09'),(2,1,'B0002',NULL,NULL)")
         main.tabControl.SelectedIndex = 3
         Assert.Equal({"1|1階|B0001|2024/03/05 14:07:09", "2||B0002|"},
                      main.dgv_TS.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join("|", Enumerable.Range(0, 4).Select(Function(c) r.Cells(c).Value))))
-        main.Dispose()
     End Sub
 
     <Fact>
     Public Sub AdministratorAccountsAreAddedEditedAndDeleted()
-        Dim main = OpenMain()
+        Dim main = NewMain(4)
         With main.dgv_SET
             .Item(1, 1).Value = "suzuki" : .Item(2, 1).Value = "pw3" : .Item(3, 1).Value = "pw3" : .Item(4, 1).Value = "鈴木"
             .Item(4, 0).Value = "主管理者"
-            Assert.Equal({"管理者情報を変更しますか？", "管理者情報を変更しました。"}, ClickOk(AddressOf main.btnUpdCertificate_Set.PerformClick))
-            Assert.Equal("admin|admin|0|主管理者" & vbLf & "suzuki|pw3|0|鈴木", Query("SELECT * FROM CERTIFICATE ORDER BY USERID"))
+            Assert.Equal({"管理者情報を変更しますか？", "管理者情報を変更しました。"}, Answer(main.btnUpdCertificate_Set))
+            Assert.Equal("admin|admin|0|主管理者;suzuki|pw3|0|鈴木", Query("SELECT * FROM CERTIFICATE ORDER BY USERID"))
             Assert.Equal({"", ""}, { .Item(6, 0).Value, .Item(6, 1).Value})
-            Assert.Equal({"ユーザーID:　　　　　　[suzuki]" & vbNewLine & "の管理者情報を削除しますか？", "管理者情報を削除しました。"}, ClickOk(Sub() ClickCell(main.dgv_SET, 0, 1)))
+            Assert.Equal({"ユーザーID:　　　　　　[suzuki]" & vbNewLine & "の管理者情報を削除しますか？", "管理者情報を削除しました。"}, Answer(Sub() ClickCell(main.dgv_SET, 0, 1)))
             Assert.Equal("admin", Query("SELECT USERID FROM CERTIFICATE"))
             Assert.Equal(2, .RowCount)
         End With
-        main.Dispose()
     End Sub
 
     <Theory>
@@ -93,13 +43,13 @@ Public Class SettingsJobsTests
     Public Sub SettingsAreWrittenToTheIni(ByVal key As String, ByVal value As String)
         If key = "DefaultLogDir" Then value = mDir & value : Directory.CreateDirectory(value)
         tSysInfo.DataType = 1 ' SSFC may be turned on only with the ID operation type
-        Dim main = OpenMain(), cwd = Environment.CurrentDirectory
+        Dim main = NewMain(4), cwd = Environment.CurrentDirectory
         ' After writing, the program reloads its settings from the ini beside the exe: here the test host's,
         ' which has none, so it makes the default log folder C:\SecureLog\ under the current folder (a name
         ' with backslashes, which only libc's rmdir takes as it is).
         Environment.CurrentDirectory = mDir
         Try
-            Dim messages = ClickOk(Sub() Change(main, key, value).PerformClick())
+            Dim messages = Answer(Sub() Change(main, key, value).PerformClick())
             Assert.Equal(2, messages.Count)
             Assert.EndsWith("設定を変更しました。", messages(1))
         Finally
@@ -107,7 +57,6 @@ Public Class SettingsJobsTests
             rmdir(mDir & "C:\SecureLog\")
         End Try
         Assert.Equal(value, stGetIni("SYSTEMINFO", key, mIni))
-        main.Dispose()
     End Sub
 
     Private Declare Function rmdir Lib "libc" (ByVal path As String) As Integer
@@ -138,11 +87,10 @@ Public Class SettingsJobsTests
     Public Sub SettingsAgainstTheRulesAreRefusedBeforeAnyWrite(ByVal key As String, ByVal value As String, ByVal ssfc As Short, ByVal message As String)
         tSysInfo.SSFCFlg = ssfc
         tSysInfo.DataType = 0
-        Dim main = OpenMain()
+        Dim main = NewMain(4)
         Dim before = File.ReadAllText(mIni)
-        Assert.Equal({message}, ClickOk(Sub() Change(main, key, If(value = "nosuchdir", mDir & value, value)).PerformClick()))
+        Assert.Equal({message}, Answer(Sub() Change(main, key, If(value = "nosuchdir", mDir & value, value)).PerformClick()))
         Assert.Equal(before, File.ReadAllText(mIni))
-        main.Dispose()
     End Sub
 
     <Theory>
@@ -151,12 +99,11 @@ Public Class SettingsJobsTests
     <InlineData(1, 0, "25:00", "2行目：開始時刻が不正です。")>
     <InlineData(1, 1, "x", "2行目：終了時刻が不正です。")>
     Public Sub HistoryColourBandsNeedValidTimes(ByVal row As Integer, ByVal col As Integer, ByVal value As String, ByVal message As String)
-        Dim main = OpenMain()
+        Dim main = NewMain(4)
         Dim before = File.ReadAllText(mIni)
         main.dgvColor_Set(col, row).Value = value
-        Assert.Equal({message}, ClickOk(AddressOf main.btnUpdFontColor_Set.PerformClick))
+        Assert.Equal({message}, Answer(main.btnUpdFontColor_Set))
         Assert.Equal(before, File.ReadAllText(mIni))
-        main.Dispose()
     End Sub
 
     <Theory>
@@ -168,25 +115,23 @@ Public Class SettingsJobsTests
     <InlineData(1, "sato", "pw", "pw", "佐藤花子佐藤花子佐藤花子", "2行目：利用者名は20バイト以内で入力してください。")>
     <InlineData(1, "admin", "pw", "pw", "", "2行目：ユーザーIDが重複しています。")>
     Public Sub AccountsAreCheckedBeforeTheUpdate(ByVal row As Integer, ByVal id As String, ByVal pw As String, ByVal pw2 As String, ByVal name As String, ByVal message As String)
-        Dim main = OpenMain()
+        Dim main = NewMain(4)
         Dim values = {id, pw, pw2, name}
         For c = 1 To 4
             If values(c - 1) <> "" AndAlso Not main.dgv_SET(c, row).ReadOnly Then main.dgv_SET(c, row).Value = values(c - 1)
         Next
-        Assert.Equal({message}, ClickOk(AddressOf main.btnUpdCertificate_Set.PerformClick))
+        Assert.Equal({message}, Answer(main.btnUpdCertificate_Set))
         Assert.Equal("admin|admin|0|管理者", Query("SELECT * FROM CERTIFICATE"))
-        main.Dispose()
     End Sub
 
     <Fact>
     Public Sub AnAccountTheDatabaseRefusesRollsBackTheWholeUpdate()
-        Dim main = OpenMain()
+        Dim main = NewMain(4)
         main.dgv_SET(4, 0).Value = "主管理者"
         main.dgv_SET(1, 1).Value = "ADMIN" : main.dgv_SET(2, 1).Value = "pw" : main.dgv_SET(3, 1).Value = "pw"
-        Assert.Equal("管理者情報の変更に失敗しました。", ClickOk(AddressOf main.btnUpdCertificate_Set.PerformClick).Last())
+        Assert.Equal("管理者情報の変更に失敗しました。", Answer(main.btnUpdCertificate_Set).Last())
         Assert.Equal("admin|admin|0|管理者", Query("SELECT * FROM CERTIFICATE"))
         Assert.Equal("U", main.dgv_SET(6, 0).Value)
-        main.Dispose()
     End Sub
 
     ''' <summary>
@@ -221,7 +166,7 @@ Public Class SettingsJobsTests
         conv.Show()
         conv.txtFolderPath.Text = folder
         Dim b = If(button = "OK", conv.btnOK, conv.btnCancel)
-        Dim messages = ClickOk(AddressOf b.PerformClick)
+        Dim messages = Answer(b)
         conv.Dispose()
         Return messages
     End Function
@@ -229,12 +174,12 @@ Public Class SettingsJobsTests
     <Fact>
     Public Sub ConvertCopiesAnOldInstallationIntoTheNewFiles()
         Assert.Equal({"データ移行が完了しました。"}, Convert(OldInstallation("", True, Line2), "OK"))
-        Assert.Equal("admin|oldpw|0|旧管理者" & vbLf & "sato|sato1|1|佐藤", Query("SELECT * FROM CERTIFICATE ORDER BY USERID"))
+        Assert.Equal("admin|oldpw|0|旧管理者;sato|sato1|1|佐藤", Query("SELECT * FROM CERTIFICATE ORDER BY USERID"))
         Assert.Equal("0102030405060708|E001|山田太郎|ヤマダタロウ|1|2030/12/31|0|メモ|1", Query("SELECT * FROM CSVWORK"))
-        Assert.Equal("1|B0001|S0001|L01|1階" & vbLf & "2|B0002|S0002|L01|2階", Query("SELECT DOORNO,BOARDNO,SERIALNO,LOTNO,NOTES FROM DOORS"))
+        Assert.Equal("1|B0001|S0001|L01|1階;2|B0002|S0002|L01|2階", Query("SELECT DOORNO,BOARDNO,SERIALNO,LOTNO,NOTES FROM DOORS"))
         Assert.Equal("7|0102030405060708|E001|山田太郎|ヤマダタロウ|1|2030/12/31|0|備考", Query("SELECT USERSID,IDM,EMPCD,EMPNM,EMPKN,VALIDFLG,VALIDTERM,CERTFLG,NOTES FROM USERS"))
-        Assert.Equal("1|7" & vbLf & "2|7" & vbLf & "0A0B0C0D0E0F1011", Query("SELECT * FROM DOORUSER;SELECT * FROM USERREGWORK"))
-        Assert.Equal("1|2011/05/10 09:15:00|開錠|0102030405060708|山田太郎" & vbLf & "1|2011/05/10 18:40:00|施錠|0102030405060708|山田太郎" & vbLf & "2|2011/05/11 07:05:00|開錠|0102030405060708|山田太郎",
+        Assert.Equal("1|7;2|7;0A0B0C0D0E0F1011", Query("SELECT * FROM DOORUSER;SELECT * FROM USERREGWORK"))
+        Assert.Equal("1|2011/05/10 09:15:00|開錠|0102030405060708|山田太郎;1|2011/05/10 18:40:00|施錠|0102030405060708|山田太郎;2|2011/05/11 07:05:00|開錠|0102030405060708|山田太郎",
                      Query("SELECT DOORNO,HISTTIME,STATUS,IDM,EMPNM FROM OPENHISTWORK ORDER BY HISTTIME"))
         Assert.Equal({"1", mDir & "old" & Path.DirectorySeparatorChar & "log", "1", "08:00", "22:00", "&H00FF00", "1"},
                      {"DoLogin", "DefaultLogDir", "DataType", "LOGPTN01.STime", "LOGPTN01.ETime", "LOGPTN01.Color", "ConvertFlg"}.Select(
@@ -264,7 +209,7 @@ Public Class SettingsJobsTests
         Assert.Equal(message, messages.Last())
         ' The database step commits before the history step starts; the history step rolls back whole.
         Assert.Equal(doors, Query("SELECT COUNT(*) FROM DOORS"))
-        Assert.Equal(If(doors = "0", "admin|admin|0|管理者", "admin|oldpw|0|旧管理者" & vbLf & "sato|sato1|1|佐藤"), Query("SELECT * FROM CERTIFICATE ORDER BY USERID"))
+        Assert.Equal(If(doors = "0", "admin|admin|0|管理者", "admin|oldpw|0|旧管理者;sato|sato1|1|佐藤"), Query("SELECT * FROM CERTIFICATE ORDER BY USERID"))
         Assert.Equal("0", Query("SELECT COUNT(*) FROM OPENHISTWORK"))
         Assert.Equal(oldData, Query("SELECT * FROM CERTIFICATE;SELECT * FROM DOORS", old & "SecureStorage.mdb"))
         Assert.Equal("0", stGetIni("SYSTEMINFO", "ConvertFlg", mIni))
