@@ -37,6 +37,8 @@ Public MustInherit Class AppFolderTest
         tSysInfo.DataType = 0
         tSysInfo.SSFCFlg = 0
         iAuth = 0   ' an administrator: all tabs usable
+        ' Mono's file dialogs open on the desktop folder and refuse a typed name while it is missing (no ~/Desktop on a fresh machine).
+        Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", Path.GetTempPath())
     End Sub
 
     Protected Sub Sql(ByVal command As String)
