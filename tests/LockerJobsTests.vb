@@ -97,12 +97,14 @@ Public Class LockerJobsTests
         main.rbtnSelectTime1_TS.Checked = True
         main.txtDate_TS.Text = target.ToString("yyyy/MM/dd")
         main.txtTime_TS.Text = "12:00:00"
+        ' The shift is taken from the clock between the click and the end of the job.
+        Dim shiftMax As Double = (target - Now).TotalSeconds
         Assert.Equal("時刻設定が完了しました。", Answer(main.btnSetting_TS).Last())
-        Dim shift As Double = (target - Now).TotalSeconds
+        Dim shiftMin As Double = (target - Now).TotalSeconds
         Dim clock As String = Array.Find(File.ReadAllLines(StateFile), Function(s) s.StartsWith("clock="))
-        Assert.InRange(CLng(clock.Substring(6)), shift - 3, shift + 3)
+        Assert.InRange(CLng(clock.Substring(6)), shiftMin - 2, shiftMax + 2)
         Dim corrected As Date = Date.Parse(Query("SELECT HISTTIME FROM OPENHISTWORK WHERE IDM='" & Yamada & "' AND LATESTFLG=1"))
-        Assert.InRange((corrected - New Date(2024, 1, 2, 3, 4, 5)).TotalSeconds, 90 + shift - 3, 90 + shift + 3)
+        Assert.InRange((corrected - New Date(2024, 1, 2, 3, 4, 5)).TotalSeconds, 90 + shiftMin - 3, 90 + shiftMax + 3)
         Assert.Equal(target.ToString("yyyy/MM/dd HH:mm:ss"), Query("SELECT SYNCTIME FROM DOORS WHERE DOORNO=1"))
         Assert.Equal(target, CDate(main.dgv_TS(4, 0).Value))
     End Sub

@@ -16,7 +16,12 @@ Friend Module MainModule
         Inherits Exception
     End Class
 
-    Public Function Main(ByVal args() As String) As Integer
+    ''' <summary>Environment.Exit で終える。Mono では Main から戻ると、待機中のスレッドプールのスレッドを最大1分待ってから終了することがある</summary>
+    Public Sub Main(ByVal args() As String)
+        Environment.Exit(Run(args))
+    End Sub
+
+    Private Function Run(ByVal args() As String) As Integer
         Dim lines() As String
         Dim code As Integer
         Dim seconds As Long
