@@ -28,6 +28,14 @@ Public Class DortaRexTests
 
     ' --- data files: save, load back into a fresh object, compare ---
 
+    ''' <summary>The header a file was loaded with: company code, ID size, serial number "SN01" and the stamp as last update.</summary>
+    Private Sub AssertHeader(ByVal p As CtrlParam, ByVal lastUpdate As Date, ByVal company As UShort, ByVal idSize As Byte)
+        Assert.Equal(company, p.CtrlCompanyCode)
+        Assert.Equal(idSize, p.IdSize)
+        Assert.Equal("SN01", p.SerialNumber)
+        Assert.Equal(stamp, lastUpdate)
+    End Sub
+
     <Theory, InlineData(False), InlineData(True)>
     Public Sub CtrlParamSavesAndLoadsBack(xml As Boolean)
         Dim file As String = TempFile()
@@ -62,11 +70,8 @@ Public Class DortaRexTests
         For i = 0 To 1
             Assert.True(u.Items(i).Equal(v.Items(i)))
         Next
-        Assert.Equal(Of UShort)(&H12AB, v.CtrlParam.CtrlCompanyCode)
         Assert.Equal(IdMode.MifareCustomId, v.CtrlParam.IdMode)
-        Assert.Equal(Of Byte)(16, v.CtrlParam.IdSize)
-        Assert.Equal("SN01", v.CtrlParam.SerialNumber)
-        Assert.Equal(stamp, v.LastUpdate)
+        AssertHeader(v.CtrlParam, v.LastUpdate, &H12AB, 16)
     End Sub
 
     <Theory, InlineData(False), InlineData(True)>
@@ -88,10 +93,7 @@ Public Class DortaRexTests
             a.OpenChargeVolt, a.CloseChargeVolt, a.CardReadVoltage},
             New Object() {b.DateTime, b.Cardid, b.Number, b.CardType, b.KeyStatus, b.OpenChargeTime, b.CloseChargeTime,
             b.OpenChargeVolt, b.CloseChargeVolt, b.CardReadVoltage})
-        Assert.Equal(Of UShort)(&H12AB, m.CtrlParam.CtrlCompanyCode)
-        Assert.Equal(Of Byte)(16, m.CtrlParam.IdSize)
-        Assert.Equal("SN01", m.CtrlParam.SerialNumber)
-        Assert.Equal(stamp, m.LastUpdate)
+        AssertHeader(m.CtrlParam, m.LastUpdate, &H12AB, 16)
     End Sub
 
     <Theory, InlineData(False), InlineData(True)>
@@ -110,10 +112,7 @@ Public Class DortaRexTests
             Assert.Equal({f.Items(i).Service, f.Items(i).Block, f.Items(i).Offset, f.Items(i).Count},
                          {g.Items(i).Service, g.Items(i).Block, g.Items(i).Offset, g.Items(i).Count})
         Next
-        Assert.Equal(Of UShort)(&HAB, g.CtrlParam.CtrlCompanyCode)
-        Assert.Equal(Of Byte)(12, g.CtrlParam.IdSize)
-        Assert.Equal("SN01", g.CtrlParam.SerialNumber)
-        Assert.Equal(stamp, g.LastUpdate)
+        AssertHeader(g.CtrlParam, g.LastUpdate, &HAB, 12)
     End Sub
 
     <Theory, InlineData(False), InlineData(True)>
@@ -131,10 +130,7 @@ Public Class DortaRexTests
         Dim a = f.Items(2), b = g.Items(2)
         Assert.Equal(New Object() {a.Block, a.Offset, a.Count, a.AuthMode, a.AuthKey},
                      New Object() {b.Block, b.Offset, b.Count, b.AuthMode, b.AuthKey})
-        Assert.Equal(Of UShort)(&HAB, g.CtrlParam.CtrlCompanyCode)
-        Assert.Equal(Of Byte)(6, g.CtrlParam.IdSize)
-        Assert.Equal("SN01", g.CtrlParam.SerialNumber)
-        Assert.Equal(stamp, g.LastUpdate)
+        AssertHeader(g.CtrlParam, g.LastUpdate, &HAB, 6)
     End Sub
 
     <Fact>
