@@ -54,6 +54,16 @@ Public MustInherit Class AppFolderTest
         End Using
     End Function
 
+    ''' <summary>socat joins a new pty, linked as link, to command (the locker stand-in); returns when the link is there (5 s at most).</summary>
+    Friend Shared Function StartSocat(ByVal link As String, ByVal command As String) As Process
+        Dim socat As Process = Process.Start("socat", "pty,link=" & link & ",raw,echo=0 ""EXEC:" & command & """")
+        For i As Integer = 1 To 100
+            If File.Exists(link) Then Exit For
+            Threading.Thread.Sleep(50)
+        Next
+        Return socat
+    End Function
+
     Private ReadOnly mMains As New List(Of frmMain)
 
     ''' <summary>

@@ -41,11 +41,7 @@ Public Class ELockerTests
     ''' <summary>socat joins a pty to the stand-in (or to another command).</summary>
     Private Sub StartLocker(Optional ByVal command As String = Nothing)
         If command Is Nothing Then command = "mono " & Path.Combine(mBin, "LockerStandIn.exe") & " " & StateFile
-        mSocat = Process.Start("socat", "pty,link=" & Tty & ",raw,echo=0 ""EXEC:" & command & """")
-        For i As Integer = 1 To 100
-            If File.Exists(Tty) Then Exit For
-            Threading.Thread.Sleep(50)
-        Next
+        mSocat = AppFolderTest.StartSocat(Tty, command)
     End Sub
 
     ''' <summary>Writes the parameter file and runs E_Locker.exe with it; returns the exit code.</summary>

@@ -38,11 +38,7 @@ Public Class LockerJobsTests
     End Property
 
     Private Sub StartLocker()
-        mSocat = Process.Start("socat", "pty,link=" & mDir & "Secu2/COM1,raw,echo=0 ""EXEC:mono " & Path.Combine(mBin, "LockerStandIn.exe") & " " & StateFile & """")
-        For i As Integer = 1 To 100
-            If File.Exists(mDir & "Secu2/COM1") Then Exit For
-            Threading.Thread.Sleep(50)
-        Next
+        mSocat = StartSocat(mDir & "Secu2/COM1", "mono " & Path.Combine(mBin, "LockerStandIn.exe") & " " & StateFile)
     End Sub
 
     <Fact>
