@@ -1,5 +1,9 @@
 Imports System.ComponentModel
 Imports System.Linq
+Imports System.Reflection
+Imports System.Runtime.InteropServices
+Imports System.Windows.Forms
+Imports System.Windows.Forms.Design
 Imports DortaRex
 
 Public Class DortaRexTests
@@ -122,8 +126,8 @@ Public Class DortaRexTests
         f.CtrlParam.CtrlCompanyCode = &HAB
         f.CtrlParam.IdSize = 6
         f.CtrlParam.SerialNumber = "SN01"
-        f.Items(2) = New MifareCustomIdItem With {.Block = 4, .Offset = 1, .Count = 6, .AuthMode = MifareAuthMode.KeyB,
-            .AuthKey = New MifareKey("01:02:03:04:05:FF")}
+        f.Items(2) = New MifareCustomIdItem(MifareAuthMode.KeyB, 4, 1, 6, {1, 2, 3, 4, 5, &HFF})
+        Assert.Equal(New MifareKey("01:02:03:04:05:FF"), f.Items(2).AuthKey)
         If xml Then f.SaveXml(file) Else f.SaveCsv(file)
         Dim g As New MifareCustomId
         If xml Then g.LoadXml(file) Else g.LoadCsv(file)
@@ -145,7 +149,47 @@ Public Class DortaRexTests
         Assert.Throws(Of CtrlParam.FileFormatException)(Sub() Call New CtrlParam().LoadCsv(sysLog))
     End Sub
 
+    <Fact>
+    Public Sub CommandBytesLeaveUnsetFieldsZero()
+        ' A freed block full of FF is what the next allocation of its size most likely gets.
+        Dim junk As IntPtr = Marshal.AllocHGlobal(34)
+        Marshal.Copy(Enumerable.Repeat(CByte(&HFF), 34).ToArray(), 0, junk, 34)
+        Marshal.FreeHGlobal(junk)
+        Dim make = Function() SecCommandBuilder.GetBytes(SecCommandBuilder.CreateUserSetUserId(Id(1, 2, 3), 16, IdMode.FelicaId).Command)
+        Dim a = make()
+        Assert.Equal(a, make())
+        Assert.Equal(New Byte(13) {}, a.Skip(20).ToArray())
+    End Sub
+
     ' --- property grid / binding helpers ---
+
+    ''' <summary>Shows the editor's drop-down in a form and ticks システム and 扉 as a click does; no Leave is raised, as under Mono.</summary>
+    Private Class TickingEditorService
+        Implements IWindowsFormsEditorService, IServiceProvider
+        Public Function GetService(serviceType As Type) As Object Implements IServiceProvider.GetService
+            Return Me
+        End Function
+        Public Sub DropDownControl(control As Control) Implements IWindowsFormsEditorService.DropDownControl
+            Using f As New Form
+                f.Controls.Add(control)
+                f.Show()
+                For Each name In {"CheckLogSystem", "CheckLogDoor"}
+                    GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(control.Controls.Find(name, True)(0), {EventArgs.Empty})
+                Next
+            End Using
+        End Sub
+        Public Sub CloseDropDown() Implements IWindowsFormsEditorService.CloseDropDown
+        End Sub
+        Public Function ShowDialog(dialog As Form) As DialogResult Implements IWindowsFormsEditorService.ShowDialog
+            Throw New NotSupportedException()
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub LogTypeEditorKeepsTheTickedBoxes()
+        Assert.Equal(LogType.System Or LogType.Card Or LogType.Key Or LogType.Door,
+                     New LogTypeEditor().EditValue(Nothing, New TickingEditorService(), LogType.Card Or LogType.Key))
+    End Sub
 
     <Fact>
     Public Sub EnumDisplayNameConverterShowsAndParsesDisplayNames()

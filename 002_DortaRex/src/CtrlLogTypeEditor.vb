@@ -10,7 +10,7 @@ Public Class CtrlLogTypeEditor
         End Set
     End Property
 
-    Private Sub CtrlLogTypeEditor_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Leave
+    Private Sub CtrlLogTypeEditor_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Leave, CheckLogSystem.Click, CheckLogCard.Click, CheckLogKey.Click, CheckLogDoor.Click, CheckLogOther.Click
         mLogType = DortaRex.LogType.None
         If Me.CheckLogSystem.Checked = True Then
             mLogType = mLogType Or DortaRex.LogType.System

@@ -581,6 +581,7 @@ Public Class MifareCustomIdItem
         mBlock = _Block
         mOffset = _Offset
         mCount = _Count
+        mAuthKey = New MifareKey(_AuthKey)
     End Sub
 
     ''' <summary>

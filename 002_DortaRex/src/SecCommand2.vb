@@ -1965,7 +1965,9 @@ Partial Public Class SecCommandBuilder
                 ' Each ByValArray field must hold at least SizeConst elements. A key, card ID,
                 ' serial number or lateral command that is too short makes StructureToPtr throw
                 ' ArgumentException here. fDeleteOld is False because the freshly allocated block
-                ' holds nothing that needs freeing.
+                ' holds nothing that needs freeing. The block is cleared first from the new b, so
+                ' bytes the structure leaves unset go out as zero.
+                System.Runtime.InteropServices.Marshal.Copy(b, 0, bufferPointer, size)
                 System.Runtime.InteropServices.Marshal.StructureToPtr(command, bufferPointer, False)
                 System.Runtime.InteropServices.Marshal.Copy(bufferPointer, b, 0, size)
             Catch ex As System.Exception
