@@ -9,6 +9,7 @@ STATE=${1:-$PWD/LockerState.txt}
 port() { sed -n '/name="SerialPortName"/,/<\/value>/s#.*<value>\(.*\)</value>.*#\1#p' "$1/E_Locker.exe.config"; }
 P2=$(port Secu2)
 P1=$(port Secu1)
+rm -f "Secu2/$P2" "Secu1/$P1"
 (cd Secu2 && exec socat pty,link="$P2",raw,echo=0 EXEC:"mono $R/stubs/LockerStandIn/bin/Debug/net48/LockerStandIn.exe $STATE") &
 S=$!
 trap 'kill $S' EXIT

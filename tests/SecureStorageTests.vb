@@ -1,4 +1,6 @@
+Imports System.Diagnostics
 Imports System.Linq
+Imports System.Text
 Imports System.Windows.Forms
 Imports SecureStorage
 
@@ -42,6 +44,59 @@ Public Class SecureStorageTests
         Assert.True(login.Visible)
         Assert.Empty(Application.OpenForms.OfType(Of frmMain)())
         login.Dispose()
+    End Sub
+
+    ''' <summary>xdotool's output for the arguments, on the test's display.</summary>
+    Private Shared Function Xdo(ByVal args As String) As String
+        Using p = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim s = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return s.Trim()
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' The visible window (form or control) showing the text, as xdotool finds it (Mono stores the text's UTF-8
+    ''' bytes as Latin-1 in WM_NAME, the name xdotool matches); waits for it unless wait is False.
+    ''' </summary>
+    Private Shared Function Find(ByVal text As String, Optional ByVal wait As Boolean = True) As String
+        Dim name As String = Encoding.GetEncoding(28591).GetString(Encoding.UTF8.GetBytes(text))
+        Return Xdo("search " & If(wait, "--sync ", "") & "--onlyvisible --name ""^" & name & "$""")
+    End Function
+
+    <Fact>
+    Public Sub ExitAfterMessageBoxesEndsTheProgramCleanly()
+        Dim app As String = mDir & "app" & Path.DirectorySeparatorChar
+        Dim bin As String = Path.Combine(mRoot, "003_SecureStorage", "src", "bin", "Debug", "net48")
+        For Each f In Directory.GetFiles(bin, "*", SearchOption.AllDirectories)
+            Directory.CreateDirectory(Path.GetDirectoryName(app & f.Substring(bin.Length + 1)))
+            File.Copy(f, app & f.Substring(bin.Length + 1))
+        Next
+        iSetIni("SYSTEMINFO", "ConvertFlg", "1", app & "SecureStorage.ini")
+        iSetIni("SYSTEMINFO", "DefaultLogDir", app & "SecureLog\", app & "SecureStorage.ini")
+        Dim psi As New ProcessStartInfo("mono", "SecureStorage.exe") With {.WorkingDirectory = app, .UseShellExecute = False, .RedirectStandardError = True}
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        Using p = Process.Start(psi)
+            Dim stderr = p.StandardError.ReadToEndAsync()
+            Find("ユーザーID")
+            ' Each empty login shows a message box, owned by the login form that stays hidden behind the main window.
+            For i As Integer = 1 To 3
+                Xdo("key Return")
+                Find("OK")
+                Xdo("key Return")
+                Do While Find("OK", False) <> ""
+                    Threading.Thread.Sleep(100)
+                Loop
+            Next
+            Xdo("type admin")
+            Xdo("key Tab")
+            Xdo("type admin")
+            Xdo("key Return")
+            Xdo("mousemove --window " & Find("終了") & " 5 5 click 1")
+            Assert.True(p.WaitForExit(30000))
+            Assert.Equal("", stderr.Result)
+            Assert.Equal(0, p.ExitCode)
+        End Using
     End Sub
 
     <Fact>

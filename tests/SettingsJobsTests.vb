@@ -79,6 +79,12 @@ Public Class SettingsJobsTests
         End Select
     End Function
 
+    <Fact>
+    Public Sub DataTypeFourOpensAndShowsItsName()
+        iSetIni("SYSTEMINFO", "DataType", "4", mIni)
+        Assert.Equal("TypeB ID運用", NewMain(4).cmbDataType_Set.Text)
+    End Sub
+
     <Theory>
     <InlineData("DefaultLogDir", " ", 0, "ログファイル初期ディレクトリを入力してください。")>
     <InlineData("DefaultLogDir", "nosuchdir", 0, "存在しないフォルダが入力されています。")>

@@ -58,6 +58,7 @@ Friend Class frmLogin
         Dim frm As New frmMain
         AddHandler frm.FormClosed, AddressOf frmMain_FormClosed
         Me.Hide()
+        AddHandler AppDomain.CurrentDomain.ProcessExit, AddressOf AppDomain_ProcessExit
         frm.Show()
 
         Exit Sub
@@ -78,6 +79,12 @@ L0:
 
     Private Sub frmMain_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
         Me.Close()
+    End Sub
+
+    ' Mono gives each message box the hidden login form as owner. Disposing it before End's
+    ' finalizers run keeps a message box's finalizer from laying it out with finalized fonts.
+    Private Sub AppDomain_ProcessExit(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.Dispose()
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click

@@ -374,6 +374,7 @@ bUpdate_SET_Err:
         cmb.Items.Add(New VB6.ListBoxItem("Felica ID運用", "1"))
         cmb.Items.Add(New VB6.ListBoxItem("Mifare UID運用", "2"))
         cmb.Items.Add(New VB6.ListBoxItem("Mifare ID運用", "3"))
+        cmb.Items.Add(New VB6.ListBoxItem("TypeB ID運用", "4"))
 
     End Sub
 End Module
