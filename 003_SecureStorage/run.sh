@@ -15,4 +15,4 @@ S=$!
 trap 'kill $S' EXIT
 for i in 1 2 3 4 5 6 7 8 9 10; do [ -e "Secu2/$P2" ] && break; sleep 0.5; done
 ln -sf "$(cd Secu2 && readlink "$P2")" "Secu1/$P1"
-LD_PRELOAD=$R/stubs/native/libmonohelper.so MONO_IOMAP=all mono SecureStorage.exe
+FONTCONFIG_FILE=$R/003_SecureStorage/fonts.conf LD_PRELOAD=$R/stubs/native/libmonohelper.so MONO_IOMAP=all mono SecureStorage.exe

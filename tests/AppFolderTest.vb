@@ -113,6 +113,14 @@ Public MustInherit Class AppFolderTest
         GetType(DataGridView).GetMethod(If(content, "OnCellContentClick", "OnCellClick"), BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(col, row)})
     End Sub
 
+    ''' <summary>Picks the item at index in a combo cell's drop-down, as a user does, and leaves the cell.</summary>
+    Protected Shared Sub Choose(ByVal grid As DataGridView, ByVal col As Integer, ByVal row As Integer, ByVal index As Integer)
+        grid.CurrentCell = grid(col, row)
+        grid.BeginEdit(True)
+        DirectCast(grid.EditingControl, ComboBox).SelectedIndex = index
+        grid.EndEdit()
+    End Sub
+
     ''' <summary>Types text into an input box or file dialog and accepts it.</summary>
     Protected Shared Sub Enter(ByVal f As Form, ByVal text As String)
         Dim box = Descendants(f).First(Function(c) TypeOf c Is TextBox OrElse (TypeOf c Is ComboBox AndAlso DirectCast(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown))

@@ -102,8 +102,11 @@ Public Class DatabaseJobsTests
         main.dgv_UI(1, 2).Value = "00AA00AA00AA00AA"
         main.dgv_UI(2, 2).Value = "Suzuki"
         main.dgv_UI(2, 1).Value = "Sato Jiro"
+        Choose(main.dgv_UI, 7, 1, 2)
+        Choose(main.dgv_UI, 9, 2, 1)
+        Assert.Equal({"0:有効", "2:無効"}, {main.dgv_UI(7, 0).FormattedValue, main.dgv_UI(7, 1).FormattedValue})
         Assert.Equal({"ユーザー情報を更新しますか？", "ユーザー情報を更新しました。"}, Answer(main.btnUPD_UI).ToArray())
-        Assert.Equal("1|Tanaka;2|Sato Jiro;3|Suzuki", Query("SELECT USERSID, EMPNM FROM USERS ORDER BY USERSID"))
+        Assert.Equal("1|Tanaka|0|0;2|Sato Jiro|2|0;3|Suzuki|0|1", Query("SELECT USERSID, EMPNM, VALIDFLG, CERTFLG FROM USERS ORDER BY USERSID"))
         Assert.Equal("3", main.dgv_UI(11, 2).Value)
         Assert.Equal({"", "Tanaka", "Sato Jiro", "Suzuki"}, main.cmbUserName_HI.Items.Cast(Of Object).Select(Function(i) i.ToString()).ToArray())
     End Sub
@@ -171,11 +174,13 @@ Public Class DatabaseJobsTests
         main.tabControl.SelectedIndex = 2
         main.btnSearch_DI.PerformClick()
         main.dgv_DI(1, 2).Value = "3"
-        main.dgv_DI(3, 2).Value = 1
+        Choose(main.dgv_DI, 3, 2, 1)
+        Choose(main.dgv_DI, 3, 1, 0)
         main.dgv_DI(6, 2).Value = "C003"
         main.dgv_DI(2, 0).Value = "Main gate"
         Assert.Equal({"扉情報を更新しますか？", "扉情報を更新しました。"}, Answer(main.btnUpd_DI).ToArray())
-        Assert.Equal("1||Main gate|;2||Back|;3|1||C003", Query("SELECT DOORNO, DOORTYPE, NOTES, COMPANYCODE FROM DOORS ORDER BY DOORNO"))
+        Assert.Equal("1||Main gate|;2|0|Back|;3|1||C003", Query("SELECT DOORNO, DOORTYPE, NOTES, COMPANYCODE FROM DOORS ORDER BY DOORNO"))
+        Assert.Equal("CylebexFM", main.dgv_DI(3, 2).FormattedValue)
         Assert.True(main.dgv_DI(1, 2).ReadOnly)
         Assert.Equal(4, main.cmbDoorNo_HI.Items.Count)
     End Sub

@@ -94,7 +94,8 @@ Public Class SecureStorageTests
             Xdo("key Return")
             Xdo("mousemove --window " & Find("終了") & " 5 5 click 1")
             Assert.True(p.WaitForExit(30000))
-            Assert.Equal("", stderr.Result)
+            ' Mono's X11 keyboard setup now and then warns that it could not set the X locale modifiers: not the program's.
+            Assert.Equal("", stderr.Result.Replace("Could not set X locale modifiers" & vbLf, ""))
             Assert.Equal(0, p.ExitCode)
         End Using
     End Sub

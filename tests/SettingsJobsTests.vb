@@ -26,8 +26,10 @@ Public Class SettingsJobsTests
         With main.dgv_SET
             .Item(1, 1).Value = "suzuki" : .Item(2, 1).Value = "pw3" : .Item(3, 1).Value = "pw3" : .Item(4, 1).Value = "鈴木"
             .Item(4, 0).Value = "主管理者"
+            Choose(main.dgv_SET, 5, 1, 1)
+            Assert.Equal({"管理者", "一般利用者"}, { .Item(5, 0).FormattedValue, .Item(5, 1).FormattedValue})
             Assert.Equal({"管理者情報を変更しますか？", "管理者情報を変更しました。"}, Answer(main.btnUpdCertificate_Set))
-            Assert.Equal("admin|admin|0|主管理者;suzuki|pw3|0|鈴木", Query("SELECT * FROM CERTIFICATE ORDER BY USERID"))
+            Assert.Equal("admin|admin|0|主管理者;suzuki|pw3|1|鈴木", Query("SELECT * FROM CERTIFICATE ORDER BY USERID"))
             Assert.Equal({"", ""}, { .Item(6, 0).Value, .Item(6, 1).Value})
             Assert.Equal({"ユーザーID:　　　　　　[suzuki]" & vbNewLine & "の管理者情報を削除しますか？", "管理者情報を削除しました。"}, Answer(Sub() ClickCell(main.dgv_SET, 0, 1)))
             Assert.Equal("admin", Query("SELECT USERID FROM CERTIFICATE"))

@@ -994,4 +994,52 @@ iSetXml_Err:
         If Runtime.InteropServices.Marshal.IsComObject(obj) Then Runtime.InteropServices.Marshal.ReleaseComObject(obj)
     End Sub
 
+    '**********************************************************************
+    '* 一覧のコンボボックス列（DataSourceがDataTable）の値と表示名を対応付ける
+    '* （MonoのDataGridViewComboBoxCellはValueMember/DisplayMemberを使わず、
+    '*   値をそのまま表示し、選ばれた表示名をセルの値の型のコンバーターで値にする）
+    '**********************************************************************
+    Sub subSetComboCellMember(ByVal dgv As DataGridView)
+        AddHandler dgv.CellFormatting, AddressOf ComboCell_CellFormatting
+        AddHandler dgv.CellValueChanged, AddressOf ComboCell_CellValueChanged
+    End Sub
+
+    '値を表示名にして表示する
+    Private Sub ComboCell_CellFormatting(ByVal sender As Object, ByVal e As DataGridViewCellFormattingEventArgs)
+        Dim col As DataGridViewComboBoxColumn = colComboCell(sender, e.ColumnIndex, e.RowIndex)
+        If col Is Nothing OrElse e.Value Is Nothing Then Exit Sub
+        Dim dr As DataRow = drComboItem(col, col.ValueMember, e.Value)
+        If dr IsNot Nothing Then
+            e.Value = dr(col.DisplayMember).ToString()
+            e.FormattingApplied = True
+        End If
+    End Sub
+
+    '選ばれた表示名は値に戻し、値はセルの値の型（Monoでは文字列）で持つ
+    '（数値のままでは、次に選ばれた表示名を数値として読もうとして確定できない）
+    Private Sub ComboCell_CellValueChanged(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+        Dim col As DataGridViewComboBoxColumn = colComboCell(sender, e.ColumnIndex, e.RowIndex)
+        If col Is Nothing Then Exit Sub
+        Dim cell As DataGridViewCell = DirectCast(sender, DataGridView)(e.ColumnIndex, e.RowIndex)
+        If cell.Value Is Nothing Then Exit Sub
+        Dim dr As DataRow = If(drComboItem(col, col.DisplayMember, cell.Value), drComboItem(col, col.ValueMember, cell.Value))
+        If dr Is Nothing Then Exit Sub
+        Dim value As Object = Convert.ChangeType(dr(col.ValueMember), cell.ValueType)
+        If Not value.Equals(cell.Value) Then cell.Value = value
+    End Sub
+
+    Private Function colComboCell(ByVal dgv As Object, ByVal iCol As Integer, ByVal iRow As Integer) As DataGridViewComboBoxColumn
+        If iCol < 0 Or iRow < 0 Then Return Nothing
+        Dim col As DataGridViewComboBoxColumn = TryCast(DirectCast(dgv, DataGridView).Columns(iCol), DataGridViewComboBoxColumn)
+        If col Is Nothing OrElse Not TypeOf col.DataSource Is DataTable Then Return Nothing
+        Return col
+    End Function
+
+    Private Function drComboItem(ByVal col As DataGridViewComboBoxColumn, ByVal stMember As String, ByVal value As Object) As DataRow
+        For Each dr As DataRow In DirectCast(col.DataSource, DataTable).Rows
+            If dr(stMember).ToString() = value.ToString() Then Return dr
+        Next
+        Return Nothing
+    End Function
+
 End Module

@@ -69,7 +69,7 @@ Partial Class frmSetOpenAuth
         Me.dgv.MultiSelect = False
         Me.dgv.Name = "dgv"
         Me.dgv.ReadOnly = True
-        Me.dgv.RowTemplate.Height = 21
+        Me.dgv.RowTemplate.Height = 30
         Me.dgv.Size = New System.Drawing.Size(571, 242)
         Me.dgv.TabIndex = 20
         '

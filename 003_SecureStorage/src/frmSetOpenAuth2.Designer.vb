@@ -74,7 +74,7 @@ Partial Class frmSetOpenAuth2
         Me.dgv.MultiSelect = False
         Me.dgv.Name = "dgv"
         Me.dgv.ReadOnly = True
-        Me.dgv.RowTemplate.Height = 21
+        Me.dgv.RowTemplate.Height = 30
         Me.dgv.Size = New System.Drawing.Size(848, 247)
         Me.dgv.TabIndex = 20
         '

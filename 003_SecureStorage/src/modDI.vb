@@ -61,6 +61,7 @@ Module modDI
             .DI_Column4.DataSource = dtType
             .DI_Column4.ValueMember = "Value"
             .DI_Column4.DisplayMember = "Display"
+            Call subSetComboCellMember(.dgv_DI)
         End With
 
         '初期表示を行う

@@ -33,6 +33,7 @@ Module modSET
             .SET_Column6.ValueMember = "Value"
             '表示メンバーを設定
             .SET_Column6.DisplayMember = "Display"
+            Call subSetComboCellMember(.dgv_SET)
 
 
             iValue = CShort(stGetIni("SYSTEMINFO", "DoLogin", tSysInfo.AppPath & "SecureStorage.ini", "0"))

@@ -51,6 +51,7 @@ Module modUI
             .UI_Column10.DataSource = dt
             .UI_Column10.ValueMember = "Value"
             .UI_Column10.DisplayMember = "Display"
+            Call subSetComboCellMember(.dgv_UI)
 
         End With
 
