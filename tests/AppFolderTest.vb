@@ -47,10 +47,15 @@ Public MustInherit Class AppFolderTest
 
     ''' <summary>sqlite3's output for the SQL on the given database file (the application's by default), its lines joined by ";".</summary>
     Protected Function Query(ByVal sql As String, Optional ByVal db As String = Nothing) As String
-        Using p = Process.Start(New ProcessStartInfo("sqlite3", """" & If(db, mDir & "SecureStorage.mdb") & """ """ & sql & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Return Output("sqlite3", """" & If(db, mDir & "SecureStorage.mdb") & """ """ & sql & """").Replace(vbLf, ";")
+    End Function
+
+    ''' <summary>What the program writes to standard output when run with the arguments, trimmed, once it has ended.</summary>
+    Protected Shared Function Output(ByVal program As String, ByVal args As String) As String
+        Using p = Process.Start(New ProcessStartInfo(program, args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
             Dim s = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
-            Return s.Trim().Replace(vbLf, ";")
+            Return s.Trim()
         End Using
     End Function
 

@@ -48,11 +48,7 @@ Public Class SecureStorageTests
 
     ''' <summary>xdotool's output for the arguments, on the test's display.</summary>
     Private Shared Function Xdo(ByVal args As String) As String
-        Using p = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Dim s = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return s.Trim()
-        End Using
+        Return Output("xdotool", args)
     End Function
 
     ''' <summary>
@@ -69,8 +65,9 @@ Public Class SecureStorageTests
         Dim app As String = mDir & "app" & Path.DirectorySeparatorChar
         Dim bin As String = Path.Combine(mRoot, "003_SecureStorage", "src", "bin", "Debug", "net48")
         For Each f In Directory.GetFiles(bin, "*", SearchOption.AllDirectories)
-            Directory.CreateDirectory(Path.GetDirectoryName(app & f.Substring(bin.Length + 1)))
-            File.Copy(f, app & f.Substring(bin.Length + 1))
+            Dim copy As String = app & f.Substring(bin.Length + 1)
+            Directory.CreateDirectory(Path.GetDirectoryName(copy))
+            File.Copy(f, copy)
         Next
         iSetIni("SYSTEMINFO", "ConvertFlg", "1", app & "SecureStorage.ini")
         iSetIni("SYSTEMINFO", "DefaultLogDir", app & "SecureLog\", app & "SecureStorage.ini")
