@@ -36,6 +36,7 @@ Public Class DatabaseJobsTests
 
     <Fact>
     Public Sub HistorySearchAndClear()
+        Assert.Equal({-1, 0, 1}, Enumerable.Range(0, 3).Select(Function(i) CInt(main.cmbUserName_HI.Items(i).ItemData)).ToArray())
         main.txtIdm_HI.Text = "0011223344556677"
         Assert.Empty(Answer(main.btnSearch_HI))
         Assert.Equal({"2024/05/02 03:00:00", "2024/05/02 12:00:00"}, Rows(main.dgv_HI, 2))
@@ -43,6 +44,15 @@ Public Class DatabaseJobsTests
         main.btnClear_HI.PerformClick()
         Assert.Equal(0, main.dgv_HI.RowCount)
         Assert.Equal("", main.txtIdm_HI.Text)
+    End Sub
+
+    <Fact>
+    Public Sub HistoryLogThatFailsToImportIsKeptAndNothingChanges()
+        File.WriteAllLines(mDir & "E_Locker_Param.txt", {"0x1000", mDir & "log.csv"})
+        File.WriteAllLines(mDir & "log.csv", {"1,0x0001,0x12AB,0x00,8,2024,05,03,10,00,00", "SN0001", "----------------", "2024,05,03"})
+        Assert.Equal({"履歴取得に失敗しました。"}, Answer(Sub() subGetOpenHistoryList(1)).ToArray())
+        Assert.True(File.Exists(mDir & "log.csv"))
+        Assert.Equal("4|2", Query("SELECT COUNT(*), SUM(LATESTFLG) FROM OPENHISTWORK"))
     End Sub
 
     <Theory>
@@ -155,6 +165,33 @@ Public Class DatabaseJobsTests
         Assert.True(main.Enabled)
     End Sub
 
+    ''' <summary>A database that refuses the new rows (here a trigger): both permission dialogs say so and stay open; nothing changes.</summary>
+    <Fact>
+    Public Sub PermissionsTheDatabaseRefusesAreReportedAndNothingChanges()
+        Sql("CREATE TRIGGER refuse BEFORE INSERT ON DOORUSER BEGIN SELECT RAISE(ABORT, 'refused'); END")
+        main.tabControl.SelectedIndex = 1
+        main.btnSearch_UI.PerformClick()
+        Dim texts = Answer(Sub() ClickCell(main.dgv_UI, 4, 1),
+                           Sub(f)
+                               ClickCell(DirectCast(f, frmSetOpenAuth).dgv, 1, 0, False)
+                               DirectCast(f, frmSetOpenAuth).btnUpd.PerformClick()
+                               DirectCast(f, frmSetOpenAuth).btnExit.PerformClick()
+                           End Sub)
+        Assert.StartsWith("開錠権限の更新に失敗しました。", texts(1))
+        Assert.Equal("2：Back", main.dgv_UI(3, 1).Value)
+        main.tabControl.SelectedIndex = 2
+        main.btnSearch_DI.PerformClick()
+        texts = Answer(Sub() ClickCell(main.dgv_DI, 5, 0),
+                       Sub(f)
+                           ClickCell(DirectCast(f, frmSetOpenAuth2).dgv, 2, 1, False)
+                           DirectCast(f, frmSetOpenAuth2).btnUpd.PerformClick()
+                           DirectCast(f, frmSetOpenAuth2).btnExit.PerformClick()
+                       End Sub)
+        Assert.StartsWith("開錠権限の更新に失敗しました。", texts(1))
+        Assert.Equal("0123456789ABCDEF", main.dgv_DI(4, 0).Value)
+        Assert.Equal("1|1;2|1;2|2", Query("SELECT * FROM DOORUSER ORDER BY DOORNO, USERSID"))
+    End Sub
+
     ' ---- Doors tab ----
 
     <Fact>
@@ -246,11 +283,15 @@ Public Class DatabaseJobsTests
     <InlineData("|h|2,0123456789ABCDEF,E001", "CSV読み込みが完了しました。", "2|1")>
     <InlineData("1|h|1,0011223344556677,E002|9,0011223344556677,E002", "CSVファイルに登録されていない扉番号が入力されています。", "1|1;2|1;2|2")>
     <InlineData("1|h|,0011223344556677,E002", "扉番号は必須項目です。", "1|1;2|1;2|2")>
+    <InlineData("1|h", "System.IO.IOException", "1|1;2|1;2|2")>
     Public Sub DoorUserCsvIsImported(ByVal lines As String, ByVal message As String, ByVal doorUser As String)
         ShowCsvButtons()
         File.WriteAllLines(mDir & "in.csv", lines.Split("|"c))
-        Dim texts = Answer(main.btnInputCsv_DI, Sub(f) Enter(f, mDir & "in.csv"))
-        Assert.Equal(message, texts.First())
+        ' A file another program holds cannot be opened: the error is shown.
+        Using If(message.StartsWith("System."), File.Open(mDir & "in.csv", FileMode.Open, FileAccess.ReadWrite, FileShare.None), Nothing)
+            Dim texts = Answer(main.btnInputCsv_DI, Sub(f) Enter(f, mDir & "in.csv"))
+            Assert.StartsWith(message, texts.First())
+        End Using
         Assert.Equal(doorUser, Query("SELECT * FROM DOORUSER ORDER BY DOORNO, USERSID"))
     End Sub
 

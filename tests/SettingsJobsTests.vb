@@ -221,6 +221,11 @@ Public Class SettingsJobsTests
         Assert.Equal("0", Query("SELECT COUNT(*) FROM OPENHISTWORK"))
         Assert.Equal(oldData, Query("SELECT * FROM CERTIFICATE;SELECT * FROM DOORS", old & "SecureStorage.mdb"))
         Assert.Equal("0", stGetIni("SYSTEMINFO", "ConvertFlg", mIni))
+        If fault <> "short csv line" Then Return
+        ' Run again once the log is mended: the copied tables are not inserted twice.
+        File.WriteAllText(old & "log/開錠履歴_2.csv", Line2 & vbCrLf)
+        Assert.Equal({"データ移行が完了しました。"}, Convert(old, "OK"))
+        Assert.Equal("2;1;1", Query("SELECT COUNT(*) FROM DOORS;SELECT COUNT(*) FROM USERS;SELECT COUNT(*) FROM CSVWORK"))
     End Sub
 
 End Class

@@ -296,6 +296,7 @@ Module basCommon
         Dim stBoardNo As String, stBoardNo_Secu As String, stCompCd As String
         Dim iSecuRo As Short, iCompCd As Short
 
+        Dim bTransFlg As Boolean = False
         On Error GoTo lRunExe_Err
 
         Dim iRetry As Short          'リトライ回数
@@ -444,7 +445,7 @@ Module basCommon
                         ' The first line of the board file needs at least five comma fields;
                         ' fields 2 to 4 are read with any "0x" removed.
                         stBoardNo_Secu = Replace(arrBoardNo(2), "0x", "")
-                        iSBoardNo = Replace(arrBoardNo(3), "0x", "")
+                        iSBoardNo = CShort("&H" & Replace(arrBoardNo(3), "0x", ""))
                         'Byte型情報を2倍する
                         iCompCd = CShort(arrBoardNo(4)) * 2
                     End If
@@ -472,6 +473,7 @@ Module basCommon
                         ws = DAODBEngine_definst.Workspaces(0)
                         db = ws.OpenDatabase(tSysInfo.AppPath & "SecureStorage.mdb", False, False, "MS Access;pwd=YOUR_DB_PASSWORD")
                         ws.BeginTrans()
+                        bTransFlg = True
                         If brGetSecuRo = True And brGetBoardNo = True And brGetCompCd = True Then
                             strSQL = "UPDATE DOORS SET DOORTYPE=" & stSqlStrChk(iSecuRo, 0) _
                                             & ",BOARDNO=" & stSqlStrChk(stCompCd, 1) _
@@ -501,6 +503,7 @@ Module basCommon
                         End If
                         db.Execute(strSQL)
                         ws.CommitTrans()
+                        bTransFlg = False
                         db.Close()
                         db = Nothing
                         ws.Close()
@@ -528,7 +531,9 @@ lRunExe_Err:
                     "                   " & vbTab & "ErrNo=" & Err.Number & ":" & Err.Description), 1)
         If IsNothing(rs) = False Then rs.Close() : rs = Nothing
         If IsNothing(db) = False Then db.Close() : db = Nothing
-        If IsNothing(ws) = False Then ws.Rollback() : ws.Close() : ws = Nothing
+        If bTransFlg = True Then ws.Rollback()
+        If IsNothing(ws) = False Then ws.Close() : ws = Nothing
+        If iGetFileNo > 0 Then FileClose(iGetFileNo)
         lRunExe = lExitcode
     End Function
     '***************************************************************************************
@@ -696,6 +701,7 @@ lRunExe_Err:
         cmb.Items.Add(New VB6.ListBoxItem("", "-1"))
         While Not rs.EOF
             cmb.Items.Add(New VB6.ListBoxItem(stChkNull(rs.Fields("EMPNM").Value, 1), CStr(iCnt)))
+            iCnt = iCnt + 1
             rs.MoveNext()
         End While
 

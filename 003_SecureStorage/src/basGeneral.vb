@@ -425,6 +425,7 @@ L0:
         Dim asParam() As String
         Dim sCardType As String
 
+        Dim bTransFlg As Boolean = False
         On Error GoTo L2
 
         ' 取込ファイル名
@@ -438,9 +439,8 @@ L0:
         sFilename = LineInput(sFile)
         FileClose(sFile)
 
-        ' sFilename now holds the log path read from the parameter file, so the Kill calls below
-        ' delete the log file itself, not E_Locker_Param.txt. If an error occurs before that line
-        ' is read, the error path deletes the parameter file instead.
+        ' sFilename now holds the log path read from the parameter file, so the Kill call below
+        ' deletes the log file itself, not E_Locker_Param.txt, once its records are committed.
         FileOpen(sFile, sFilename, OpenMode.Input)
 
         Dim asParams() As String
@@ -449,9 +449,9 @@ L0:
             sString = LineInput(sFile)
             asParams = Split(sString, ",")
             ' Header field 3 holds the card type. Any "0x" prefix is removed and the rest is
-            ' parsed with CShort, so "0x02" becomes 2. This file value, not tSysInfo.DataType,
+            ' read as hex, so "0x02" becomes 2. This file value, not tSysInfo.DataType,
             ' picks the matching rule below.
-            intCardType = CShort(Replace(asParams(3), "0x", ""))
+            intCardType = CShort("&H" & Replace(asParams(3), "0x", ""))
             ' Field 4 is a byte count, and IDs are hex text with two characters per byte. A value
             ' of 8 keeps the first 16 characters of each ID.
             intLen = CShort(asParams(4)) * 2
@@ -474,6 +474,7 @@ L0:
         ' Everything from clearing LATESTFLG to the name update runs in one transaction. Any error
         ' rolls it all back in the L2 handler.
         oDBWrk.BeginTrans()
+        bTransFlg = True
         ' オープン履歴作業テーブルの更新（始）
         sSQL = "UPDATE OPENHISTWORK SET LATESTFLG = 0 WHERE DOORNO=" & stSqlStrChk(iDoorNo, 0)
         oDB.Execute(sSQL, DAO.RecordsetOptionEnum.dbFailOnError)
@@ -670,20 +671,14 @@ L2:
         End If
 
         If IsNothing(oDBWrk) = FALSE Then
-            oDBWrk.Rollback()
+            If bTransFlg = True Then oDBWrk.Rollback()
             oDBWrk.Close()
             oDBWrk = Nothing
         End If
 
         ' ファイルのクローズ
+        ' The file is kept, since the transaction was rolled back and it still holds the records.
         FileClose(sFile)
-        ' 元ファイル削除
-        If sFilename.Length > 0 Then
-
-            ' The file is deleted here even though the transaction was rolled back, so its records
-            ' cannot be imported again from the same file.
-            Kill(sFilename)
-        End If
         Exit Sub
 
     End Sub

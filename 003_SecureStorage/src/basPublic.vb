@@ -120,7 +120,7 @@ Module basPublic
     ''' -1 is the signed form of 0xFFFFFFFF.
     ''' </summary>
     Public Const WAIT_FAILED As Integer = -1
-    Public Const INFINITE As Integer = &HFFFF
+    Public Const INFINITE As Integer = &HFFFFFFFF
     Public Const STATUS_PENDING As Integer = &H103
     ''' <summary>
     ''' GetExitCodeProcess returns 259 while the process still runs, so a process that exits with

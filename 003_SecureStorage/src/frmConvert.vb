@@ -137,6 +137,12 @@ Friend Class frmConvert
         ' bTransFlg tells the error handler whether a rollback is still due.
         bTransFlg = True
 
+        ' The tables copied below as they are start empty, so a rerun after a later step failed
+        ' does not insert their rows twice.
+        For Each w_SQLStr In New String() {"CSVWORK", "DOORS", "USERS", "DOORUSER", "USERREGWORK"}
+            w_newDB.Execute("DELETE FROM " & w_SQLStr, DAO.RecordsetOptionEnum.dbFailOnError)
+        Next
+
         'CERTIFICATEテーブルのデータ移行
         '旧ＳＳファイルCERTIFICATEテーブルのデータを旧から取得
 
@@ -170,8 +176,7 @@ Friend Class frmConvert
             w_newRS2 = Nothing
 
             ' Only CERTIFICATE rows are matched by USERID, then updated or inserted. The other
-            ' tables are inserted as they are, so running the migration a second time inserts
-            ' their rows again.
+            ' tables were emptied above and are inserted as they are.
             If w_RecExistFlg = True Then
                 'CERTIFICATEテーブルを新規ファイルにＵＰＤＡＴＥ
                 w_SQLStr = "UPDATE CERTIFICATE " _
@@ -398,6 +403,7 @@ DB_MDBOpen_Err:
         Dim w_strDirName As String
         Dim w_strArray() As String
         Dim w_strSQL As String
+        Dim bTransFlg As Boolean = False
 
 
         On Error GoTo DB_bRegOpenHistory_Err
@@ -423,6 +429,7 @@ DB_MDBOpen_Err:
 
         '開錠履歴トランザクション開始
         w_DAOWSpace.BeginTrans()
+        bTransFlg = True
 
         w_SQLStr = "SELECT DOORNO FROM DOORS"
         w_sysRS = w_sysDB.OpenRecordset(w_SQLStr, DAO.RecordsetTypeEnum.dbOpenDynaset)
@@ -499,6 +506,7 @@ DB_MDBOpen_Err:
 
         '開錠履歴トランザクション終了
         w_DAOWSpace.CommitTrans()
+        bTransFlg = False
 
         'RecordSet終了
         w_sysRS.Close()
@@ -518,6 +526,7 @@ DB_MDBOpen_Err:
 
 DB_bRegOpenHistory_Err:
         MsgBox(Err.Description, MsgBoxStyle.Exclamation, My.Application.Info.Title)
+        If iFno > 0 Then FileClose(iFno)
 
         If Not IsNothing(w_sysRS) Then
             w_sysRS.Close()
@@ -530,7 +539,7 @@ DB_bRegOpenHistory_Err:
         End If
 
         If Not IsNothing(w_DAOWSpace) Then
-            w_DAOWSpace.Rollback()
+            If bTransFlg = True Then w_DAOWSpace.Rollback()
             w_DAOWSpace.Close()
             w_DAOWSpace = Nothing
         End If

@@ -146,6 +146,7 @@ Public Class frmSetOpenAuth
         Dim stDoorNo As String = ""
         Dim i As Integer
         Dim doorNames As String = ""
+        Dim bTransFlg As Boolean = False
 
         If MsgBoxResult.Ok = MsgBox("開錠権限を更新しますか？", MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, My.Application.Info.Title) Then
 
@@ -155,6 +156,8 @@ Public Class frmSetOpenAuth
             ' The delete and all inserts share one transaction. Any failure raises through
             ' dbFailOnError into the handler, which rolls back, so the old rows are not lost.
             ws.BeginTrans()
+            ' bTransFlg tells the error handler whether a rollback is still due.
+            bTransFlg = True
 
             stSql = "DELETE FROM DOORUSER WHERE USERSID = " & stSqlStrChk(usersId, 0)
             db.Execute(stSql, DAO.RecordsetOptionEnum.dbFailOnError)
@@ -181,13 +184,14 @@ Public Class frmSetOpenAuth
                 doorNames = doorNames.Substring(0, doorNames.Length - 1)
             End If
 
+            ws.CommitTrans(0)
+            bTransFlg = False
+
             ' The main grid gets the labels in column 3 and the raw door numbers in column 14,
-            ' which is the column read back on load.
+            ' which is the column read back on load, once the rows are committed.
             frm.dgv_UI.Item(3, selectedIndex).Value = stDoorNo
             frm.dgv_UI.Item(14, selectedIndex).Value = doorNames
             isUpdate_UI = True
-
-            ws.CommitTrans(0)
 
             db.Close()
             db = Nothing
@@ -203,13 +207,14 @@ Public Class frmSetOpenAuth
 
         Exit Sub
 ErrHandler:
+        MsgBox("開錠権限の更新に失敗しました。" & vbCrLf & "ErrNo=" & Err.Number & ":" & Err.Description, MsgBoxStyle.Exclamation, My.Application.Info.Title)
         If Not IsNothing(db) Then
             db.Close()
             db = Nothing
         End If
 
         If Not IsNothing(ws) Then
-            ws.Rollback()
+            If bTransFlg = True Then ws.Rollback()
             ws.Close()
             ws = Nothing
         End If

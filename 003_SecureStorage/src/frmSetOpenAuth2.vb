@@ -223,8 +223,10 @@ Public Class frmSetOpenAuth2
         Dim empCd As String = ""
         Dim userIdChk As String = ""
 
-        ' Any error jumps to ErrorPro, which closes and rolls back without a message and leaves
-        ' the form open.
+        Dim bTransFlg As Boolean = False
+
+        ' Any error jumps to ErrorPro, which shows it, closes and rolls back, and leaves the form
+        ' open.
         On Error GoTo ErrorPro
 
         If MsgBoxResult.Ok = MsgBox("開錠権限を更新しますか？", _
@@ -236,6 +238,8 @@ Public Class frmSetOpenAuth2
             DB = ws.OpenDatabase(tSysInfo.AppPath & "SecureStorage.mdb", False, False, "MS Access;pwd=<DB_PASSWORD>")
 
             ws.BeginTrans()
+            ' bTransFlg tells the error handler whether a rollback is still due.
+            bTransFlg = True
 
             strSql = "DELETE FROM DOORUSER WHERE DOORNO = " & stSqlStrChk(doorNo, 0)
             DB.Execute(strSql, DAO.RecordsetOptionEnum.dbFailOnError)
@@ -263,11 +267,12 @@ Public Class frmSetOpenAuth2
                 userIdChk = userIdChk.Substring(0, userIdChk.Length - 1)
             End If
 
+            ws.CommitTrans()
+            bTransFlg = False
+
             frm.dgv_DI.Item(4, selectedIndex).Value = empCd
             frm.dgv_DI.Item(12, selectedIndex).Value = userIdChk
             isUpdate_DI = True
-
-            ws.CommitTrans()
 
             DB.Close()
             DB = Nothing
@@ -286,12 +291,13 @@ Public Class frmSetOpenAuth2
         Exit Sub
 
 ErrorPro:
+        MsgBox("開錠権限の更新に失敗しました。" & vbCrLf & "ErrNo=" & Err.Number & ":" & Err.Description, MsgBoxStyle.Exclamation, My.Application.Info.Title)
         If Not IsNothing(DB) Then
             DB.Close()
             DB = Nothing
         End If
         If Not IsNothing(ws) Then
-            ws.Rollback()
+            If bTransFlg = True Then ws.Rollback()
             ws.Close()
             ws = Nothing
         End If
@@ -421,7 +427,8 @@ ErrorPro:
         FileOpen(fileNo, stFile, OpenMode.Output)
 
         'ヘッダファイル　=> 0x0000, 0x0001, 0x8000, 64x件数, CsvLen  
-        PrintLine(fileNo, j & ", 0x0000, 0x0001, 0x" & VB6.Format(tSysInfo.DataType, "00") & ", " & userCodeLen & ", " & VB6.Format(Now, "yyyy") & "," & VB6.Format(Now, "mm") & "," & VB6.Format(Now, "dd") & ", " & VB6.Format(Now, "hh") & "," & VB6.Format(Now, "nn") & "," & VB6.Format(Now, "ss"))
+        Dim dtNow As Date = Now
+        PrintLine(fileNo, j & ", 0x0000, 0x0001, 0x" & VB6.Format(tSysInfo.DataType, "00") & ", " & userCodeLen & ", " & VB6.Format(dtNow, "yyyy") & "," & VB6.Format(dtNow, "mm") & "," & VB6.Format(dtNow, "dd") & ", " & VB6.Format(dtNow, "hh") & "," & VB6.Format(dtNow, "nn") & "," & VB6.Format(dtNow, "ss"))
 
         PrintLine(fileNo, "###############")
         PrintLine(fileNo, "###############")
@@ -678,7 +685,7 @@ Ret:
             ' ヘッダ行読み込み  
             str = LineInput(fileNo)
             strBuf = Split(str, ",")
-            userCodeLen = Replace(strBuf(3), "0x", "")
+            userCodeLen = CShort("&H" & Replace(strBuf(3), "0x", ""))
             ' userCodeLen here gets the fourth header field with "0x" removed, the type code, and
             ' that picks the branch below; csvLen is the fifth field doubled, so a header "5,
             ' 0x0000, 0x0001, 0x02, 8, ..." gives branch 2 and takes 16 characters from each line.
@@ -731,9 +738,11 @@ Ret:
                             '新ノートルの場合
                             'ログは９つ取ってくるため先頭から部分を取り出す
                             idmStr = Trim(Replace(str, "0x", ""))
-                            ' Every "00" pair in the line is removed, trailing padding included,
-                            ' before comparing with column 6.
-                            idmStr = Replace(idmStr, "00", "")
+                            ' Only the "00" pairs of the trailing padding are removed before
+                            ' comparing with column 6.
+                            Do While Strings.Right(idmStr, 2) = "00"
+                                idmStr = Strings.Left(idmStr, Len(idmStr) - 2)
+                            Loop
 
                         Else
                             '従来ノートル　従来SSFCの場合

@@ -432,13 +432,13 @@ ERROR_EXIT:
                     '扉番号
                     If .dgv_DI(1, i).Value = "" Then
                         MsgBox((i + 1) & "行目：扉番号を入力してください。", MsgBoxStyle.Exclamation, My.Application.Info.Title)
-                        Exit Function
+                        GoTo ERROR_EXIT
                     End If
                     ' The door number goes into the SQL below without quotes, so it has to be
                     ' numeric first.
                     If IsNumeric(.dgv_DI(1, i).Value) = False Then
                         MsgBox((i + 1) & "行目：扉番号は数値で入力してください。", MsgBoxStyle.Exclamation, My.Application.Info.Title)
-                        Exit Function
+                        GoTo ERROR_EXIT
                     End If
 
                     '扉番号が既に登録されている場合
@@ -449,7 +449,7 @@ ERROR_EXIT:
                     If Not rsAtd.EOF Then
                         If CType(rsAtd.Fields("CNT").Value, Integer) > 0 Then
                             MsgBox((i + 1) & "行目：既に登録されている扉番号です。", MsgBoxStyle.Exclamation, My.Application.Info.Title)
-                            Exit Function
+                            GoTo ERROR_EXIT
                         End If
                     End If
                     rsAtd.Close()
@@ -460,7 +460,7 @@ ERROR_EXIT:
                         If i <> j Then
                             If .dgv_DI(1, i).Value = .dgv_DI(1, j).Value Then
                                 MsgBox((i + 1) & "行目：扉番号が重複しています。", MsgBoxStyle.Exclamation, My.Application.Info.Title)
-                                Exit Function
+                                GoTo ERROR_EXIT
                             End If
                         End If
                     Next
@@ -478,7 +478,7 @@ ERROR_EXIT:
 
         Exit Function
 
-' On error this returns False without a message.
+' On error, or after a check's message, this returns False.
 ERROR_EXIT:
 
         'オブジェクト変数の解放
@@ -518,6 +518,7 @@ ERROR_EXIT:
         Dim dbsNwd As Database                 'Databaseオブジェクト
         Dim wsNwd As Workspace                 'Workspaceオブジェクト
         Dim stSql As String              'String
+        Dim bTransFlg As Boolean = False
 
         'データベースを開く
         wsNwd = DAODBEngine_definst.Workspaces(0)
@@ -528,6 +529,7 @@ ERROR_EXIT:
         ' All inserts and updates run in one transaction. dbFailOnError turns any failing
         ' statement into an error, ERROR_EXIT rolls back, and no row is saved.
         wsNwd.BeginTrans()
+        bTransFlg = True
         With frm
             For i As Integer = 0 To .dgv_DI.RowCount - 1
                 If .dgv_DI(11, i).Value = "I" Then
@@ -621,7 +623,7 @@ ERROR_EXIT:
             dbsNwd = Nothing
         End If
         If Not IsNothing(wsNwd) Then
-            wsNwd.Rollback()
+            If bTransFlg = True Then wsNwd.Rollback()
             wsNwd.Close()
             wsNwd = Nothing
         End If
@@ -653,6 +655,7 @@ ERROR_EXIT:
 
         Dim dbsNwd As Database                 'Databaseオブジェクト
         Dim wsNwd As Workspace                 'Workspaceオブジェクト
+        Dim bTransFlg As Boolean = False
         Dim stSql As String              'String
 
         'データベースを開く
@@ -663,6 +666,7 @@ ERROR_EXIT:
         ' leaves both tables unchanged, and no DOORUSER row is left pointing at a removed door. A
         ' door number that does not exist deletes nothing and still returns True.
         wsNwd.BeginTrans()
+        bTransFlg = True
         stSql = "DELETE FROM DOORUSER WHERE DOORNO=" &
                 stSqlStrChk(doorNo, 0)
 
@@ -705,7 +709,7 @@ ERROR_EXIT:
             dbsNwd = Nothing
         End If
         If Not IsNothing(wsNwd) Then
-            wsNwd.Rollback()
+            If bTransFlg = True Then wsNwd.Rollback()
             wsNwd.Close()
             wsNwd = Nothing
         End If
@@ -1134,6 +1138,8 @@ ERROR_EXIT:
                     MsgBox("登録されていない扉番号です。", MsgBoxStyle.Exclamation, My.Application.Info.Title)
                     Exit Sub
                 End If
+                rsNwd.Close() : rsNwd = Nothing
+                dbsNwd.Close() : dbsNwd = Nothing
 
             End If
 
@@ -1222,6 +1228,7 @@ ERROR_EXIT:
         Dim dataBuf As String
         Dim stLine As String
         Dim stUsersID As String
+        Dim bTransFlg As Boolean = False
         Dim stFieldsO As Object
         Dim stFieldsE As Object
 
@@ -1251,6 +1258,7 @@ ERROR_EXIT:
                 ' The transaction begins before the delete, so the old assignments come back if
                 ' any later line fails.
                 wsNwd.BeginTrans()
+                bTransFlg = True
 
                 '処理初期設定
                 dataBuf = ""
@@ -1339,6 +1347,7 @@ ERROR_EXIT:
                 ' All deletes and inserts commit together; an exception before this point rolls
                 ' all of them back.
                 wsNwd.CommitTrans()
+                bTransFlg = False
 
                 MsgBox("CSV読み込みが完了しました。", MsgBoxStyle.Information, My.Application.Info.Title)
 
@@ -1352,7 +1361,7 @@ ERROR_EXIT:
             MsgBox(ex.ToString())
 
             'ロールバック
-            wsNwd.Rollback()
+            If bTransFlg = True Then wsNwd.Rollback()
 
         Finally
             FileClose(fp)

@@ -121,6 +121,7 @@ Module modSET
         bDelete_SET = False
 
         '関数内で発生するエラーを横取りする
+        Dim bTransFlg As Boolean = False
         On Error GoTo bDelete_SET_Err
 
 
@@ -132,6 +133,7 @@ Module modSET
         dbOrn = cnOrg.OpenDatabase(tSysInfo.AppPath & "SecureStorage.mdb", False, False, "MS Access;pwd=YOUR_DB_PASSWORD")
 
         cnOrg.BeginTrans()
+        bTransFlg = True
 
         '認証テーブルの削除
         strSql = "DELETE FROM CERTIFICATE WHERE USERID = " & stSqlStrChk(userId, 1)
@@ -154,7 +156,7 @@ bDelete_SET_Err:
             dbOrn.Close() : dbOrn = Nothing
         End If
         If IsNothing(cnOrg) = False Then
-            cnOrg.Rollback()
+            If bTransFlg = True Then cnOrg.Rollback()
             cnOrg.Close() : cnOrg = Nothing
         End If
 
@@ -271,6 +273,7 @@ bDelete_SET_Err:
         bUpdate_SET = False
 
         '関数内で発生するエラーを横取りする
+        Dim bTransFlg As Boolean = False
         On Error GoTo bUpdate_SET_Err
 
         '-------------------------------------------
@@ -283,6 +286,7 @@ bDelete_SET_Err:
         'トランザクション開始
         '-------------------------------------------
         cnOrg.BeginTrans()
+        bTransFlg = True
 
 
         '-------------------------------------------
@@ -322,6 +326,7 @@ bDelete_SET_Err:
         'トランザクション完了
         '-------------------------------------------
         cnOrg.CommitTrans()
+        bTransFlg = False
 
         '-------------------------------------------
         'ログファイル出力
@@ -355,7 +360,7 @@ bUpdate_SET_Err:
             dbOrn.Close() : dbOrn = Nothing
         End If
         If IsNothing(cnOrg) = False Then
-            cnOrg.Rollback()
+            If bTransFlg = True Then cnOrg.Rollback()
             cnOrg.Close() : cnOrg = Nothing
         End If
 

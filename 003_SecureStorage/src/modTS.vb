@@ -413,6 +413,7 @@ Module modTS
                                       ByVal dt As TextBox, _
                                       ByVal time As TextBox) As Boolean
         ' Any error jumps to ERROR_, which closes what was opened and rolls back the transaction.
+        Dim bTransFlg As Boolean = False
         On Error GoTo ERROR_
 
         Dim wsE As Workspace
@@ -426,6 +427,7 @@ Module modTS
         wsE = DAODBEngine_definst.Workspaces(0)
         [datE] = wsE.OpenDatabase(tSysInfo.AppPath & "SecureStorage.mdb", False, False, "MS Access;pwd=YOUR_DB_PASSWORD")
         wsE.BeginTrans()
+        bTransFlg = True
 
         ' The entered option stores the text the user confirmed, and the other option stores the
         ' database's NOW.
@@ -445,6 +447,7 @@ Module modTS
         [datE].Execute(stSQL, RecordsetOptionEnum.dbFailOnError)
         ' Committed before the read-back, so the grid shows the stored value.
         wsE.CommitTrans(0)
+        bTransFlg = False
 
         'データを再取得してテキストボックスに表示
         stSQL = "SELECT SYNCTIME FROM DOORS " & _
@@ -476,7 +479,7 @@ ERROR_:
             [datE] = Nothing
         End If
         If IsNothing(wsE) = False Then
-            wsE.Rollback()
+            If bTransFlg = True Then wsE.Rollback()
             wsE.Close()
             wsE = Nothing
         End If

@@ -358,6 +358,7 @@ ERR_FETCH:
         Dim ws As DAO.Workspace
         Dim col As Integer
 
+        Dim bTransFlg As Boolean = False
         On Error GoTo ERR_UPD
 
         ws = DAODBEngine_definst.Workspaces(0)
@@ -367,6 +368,7 @@ ERR_FETCH:
         ' All rows are written in one transaction, so an error in any row rolls back every row of
         ' this save.
         ws.BeginTrans()
+        bTransFlg = True
 
         With frm
 
@@ -505,7 +507,7 @@ ERR_UPD:
             db = Nothing
         End If
         If IsNothing(ws) = False Then
-            ws.Rollback()
+            If bTransFlg = True Then ws.Rollback()
             ws.Close()
             ws = Nothing
         End If
@@ -712,12 +714,14 @@ ERR_UPD:
         Dim ws As DAO.Workspace
         Dim usersid As String = ""
 
+        Dim bTransFlg As Boolean = False
         On Error GoTo ERR_UPD
 
         ws = DAODBEngine_definst.Workspaces(0)
         db = ws.OpenDatabase(tSysInfo.AppPath & "SecureStorage.mdb",
                                 False, False, "MS Access;pwd=YOUR_DB_PASSWORD")
         ws.BeginTrans()
+        bTransFlg = True
 
         Select Case tSysInfo.DataType
             Case DataType.dtIDmOnly,
@@ -770,7 +774,7 @@ ERR_UPD:
             db = Nothing
         End If
         If IsNothing(ws) = False Then
-            ws.Rollback()
+            If bTransFlg = True Then ws.Rollback()
             ws.Close()
             ws = Nothing
         End If
