@@ -117,6 +117,19 @@ Public Class ELockerTests
         Assert.InRange(CLng(clock.Substring(6)), 3598L, 3602L)
     End Sub
 
+    ''' <summary>
+    ''' The clock reply with a bad checksum is asked for again with NACK; the locker's reply sent then completes
+    ''' the command.
+    ''' </summary>
+    <Theory, InlineData("\003\010", 1)>
+    Public Sub BadRepliesAreAskedForAgain(ByVal frameEnd As String, ByVal nacks As Integer)
+        Dim script As String = Path.Combine(mDir, "locker.sh")
+        File.WriteAllText(script, "head -c 12 >/dev/null; printf '\006\002\001\000\004\000\001\000\000" & frameEnd &
+            "'; head -c " & nacks & " >/dev/null; printf '\002\001\000\004\000\001\000\000\003\007'; cat >/dev/null")
+        StartLocker("sh " & script)
+        Assert.Equal(0, Run("0x2000", "0"))
+    End Sub
+
     <Fact>
     Public Sub ParamFileErrorsExitWithTheirCodes()
         Assert.Equal(1, RunWith(Path.Combine(mDir, "none.txt")))

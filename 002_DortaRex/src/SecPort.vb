@@ -735,7 +735,8 @@ Public Class SecPort
                     SendCompletionMethod(recvCommand, Nothing, False)
 
                 ElseIf mCmdPhase = CmdPhase.SendNack Then
-                    mCmdPhase = CmdPhase.Idle
+                    mCmdPhase = CmdPhase.WaitResponse
+                    TimerSerialResponse.Start()
                 End If
 
             End SyncLock
