@@ -605,7 +605,8 @@ Public Class SecPort
                                 If c = ETX Then
                                     mCmdPhase = CmdPhase.ReceiveBcc
                                 Else
-                                    mCmdPhase = CmdPhase.Idle
+                                    mCmdPhase = CmdPhase.SendNack
+                                    WriteData(New Byte() {NACK})
                                 End If
                             Case CmdPhase.ReceiveBcc
                                 Dim retByte(0) As Byte
