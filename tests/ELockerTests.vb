@@ -118,10 +118,11 @@ Public Class ELockerTests
     End Sub
 
     ''' <summary>
-    ''' The clock reply with a bad checksum or with a wrong byte for ETX is asked for again with NACK; the locker's
-    ''' reply sent then completes the command.
+    ''' The clock reply with a bad checksum, with a wrong byte for ETX, or cut short (and the locker silent until
+    ''' the second NACK, sent when the response timer runs out) is asked for again with NACK; the locker's reply
+    ''' sent then completes the command.
     ''' </summary>
-    <Theory, InlineData("\003\010", 1), InlineData("\004\007", 1)>
+    <Theory, InlineData("\003\010", 1), InlineData("\004\007", 1), InlineData("", 2)>
     Public Sub BadRepliesAreAskedForAgain(ByVal frameEnd As String, ByVal nacks As Integer)
         Dim script As String = Path.Combine(mDir, "locker.sh")
         File.WriteAllText(script, "head -c 12 >/dev/null; printf '\006\002\001\000\004\000\001\000\000" & frameEnd &

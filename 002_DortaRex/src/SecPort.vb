@@ -1217,6 +1217,7 @@ Public Class SecPort
                     ReDim data(0)
                     data(0) = NACK
                     mRetrySend += 1
+                    TimerSerialResponse.Start()
                     mCmdPhase = CmdPhase.WaitResponse
                     WriteData(data)
                 Else
