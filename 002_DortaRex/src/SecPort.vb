@@ -674,7 +674,7 @@ Public Class SecPort
                                     Dim decByteArray() As Byte = Nothing
                                     decByteArray = DecryptUserData(rcvData, mCmdParam.Command.SessionKey, mCmdParam.Command.SessionIv)
                                     If decByteArray Is Nothing OrElse decByteArray.Length < Marshal.SizeOf(GetType(UShort)) Then
-                                        Exit Try
+                                        Throw New InvalidDataException()
                                     End If
                                     seqNumber = NetworkToHostOrder(BitConverter.ToUInt16(decByteArray, 0))
                                     ReDim commandData(decByteArray.Length - Marshal.SizeOf(GetType(UShort)) - 1)
@@ -682,7 +682,7 @@ Public Class SecPort
                                         decByteArray.Length - Marshal.SizeOf(GetType(UShort)))
                                 ElseIf mUserAddSequenceNumber Then
                                     If rcvData Is Nothing OrElse rcvData.Length < Marshal.SizeOf(GetType(UShort)) Then
-                                        Exit Try
+                                        Throw New InvalidDataException()
                                     End If
                                     seqNumber = NetworkToHostOrder(BitConverter.ToUInt16(rcvData, 0))
                                     ReDim commandData(rcvData.Length - Marshal.SizeOf(GetType(UShort)) - 1)
@@ -703,7 +703,7 @@ Public Class SecPort
                                     Dim decByteArray() As Byte = Nothing
                                     decByteArray = DecryptVendorData(rcvData, mCmdParam.Command.SessionKey, mCmdParam.Command.SessionIv)
                                     If decByteArray Is Nothing OrElse decByteArray.Length < Marshal.SizeOf(GetType(UShort)) Then
-                                        Exit Try
+                                        Throw New InvalidDataException()
                                     End If
                                     seqNumber = NetworkToHostOrder(BitConverter.ToUInt16(decByteArray, 0))
                                     ReDim commandData(decByteArray.Length - Marshal.SizeOf(GetType(UShort)) - 1)
@@ -711,7 +711,7 @@ Public Class SecPort
                                         decByteArray.Length - Marshal.SizeOf(GetType(UShort)))
                                 ElseIf mVendorAddSequenceNumber Then
                                     If rcvData Is Nothing OrElse rcvData.Length < Marshal.SizeOf(GetType(UShort)) Then
-                                        Exit Try
+                                        Throw New InvalidDataException()
                                     End If
                                     seqNumber = NetworkToHostOrder(BitConverter.ToUInt16(rcvData, 0))
                                     ReDim commandData(rcvData.Length - Marshal.SizeOf(GetType(UShort)) - 1)
@@ -733,7 +733,7 @@ Public Class SecPort
                             End If
                     End Select
                     recvCommand = New SecResponse(mReadCommandType, commandData)
-                    SendCompletionMethod(recvCommand, Nothing, False)
+                    SendCompletionMethod(recvCommand, excDecrypt, False)
 
                 ElseIf mCmdPhase = CmdPhase.SendNack Then
                     mCmdPhase = CmdPhase.WaitResponse
