@@ -1154,6 +1154,7 @@ Public Class SecPort
 
         TimerSerialTimeout.Stop()
         TimerSerialRetry.Stop()
+        TimerSerialResponse.Stop()
         OnRecvCommand(RecvCommand)
 
         SyncLock mSync
