@@ -91,7 +91,7 @@ Public Class DortaRexTests
         If xml Then lg.SaveXml(file) Else lg.SaveCsv(file)
         Dim m As New Log
         If xml Then m.LoadXml(file) Else m.LoadCsv(file)
-        Dim a As LogItem = lg.Items(0), b As LogItem = m.Items(0)
+        Dim a As LogItem = lg.Items(0).Clone(), b As LogItem = m.Items(0)
         Assert.Equal(1, m.Items.Count)
         Assert.Equal(New Object() {a.DateTime, a.Cardid, a.Number, a.CardType, a.KeyStatus, a.OpenChargeTime, a.CloseChargeTime,
             a.OpenChargeVolt, a.CloseChargeVolt, a.CardReadVoltage},

@@ -76,6 +76,11 @@ Public Class LogItem
         ret.mCardType = Me.mCardType
         ret.mKeyStatus = Me.mKeyStatus
         ret.mCardid = Me.mCardid
+        ret.mOpenChargeTime = Me.mOpenChargeTime
+        ret.mCloseChargeTime = Me.mCloseChargeTime
+        ret.mOpenChargeVolt = Me.mOpenChargeVolt
+        ret.mCloseChargeVolt = Me.mCloseChargeVolt
+        ret.mCardReadVoltage = Me.mCardReadVoltage
         Return ret
     End Function
 
