@@ -125,6 +125,7 @@ Public Class DortaRexTests
         Dim f As New MifareCustomId With {.LastUpdate = stamp}
         f.CtrlParam.CtrlCompanyCode = &HAB
         f.CtrlParam.IdSize = 6
+        f.CtrlParam.IdMode = IdMode.MifareCustomId
         f.CtrlParam.SerialNumber = "SN01"
         f.Items(2) = New MifareCustomIdItem(MifareAuthMode.KeyB, 4, 1, 6, {1, 2, 3, 4, 5, &HFF})
         Assert.Equal(New MifareKey("01:02:03:04:05:FF"), f.Items(2).AuthKey)
@@ -134,6 +135,7 @@ Public Class DortaRexTests
         Dim a = f.Items(2), b = g.Items(2)
         Assert.Equal(New Object() {a.Block, a.Offset, a.Count, a.AuthMode, a.AuthKey},
                      New Object() {b.Block, b.Offset, b.Count, b.AuthMode, b.AuthKey})
+        Assert.Equal(IdMode.MifareCustomId, g.CtrlParam.IdMode)
         AssertHeader(g.CtrlParam, g.LastUpdate, &HAB, 6)
     End Sub
 

@@ -209,6 +209,11 @@ Public Class MifareCustomId
         aattr.Value = mCtrlParam.IdSize.ToString()
         il.Attributes.Append(aattr)
 
+        ' IDモード
+        aattr = docA.CreateAttribute("IdMode")
+        aattr.Value = CStr(CInt(mCtrlParam.IdMode))
+        il.Attributes.Append(aattr)
+
         ' データ
         For index = 0 To Items.Count - 1
             item = CType(Items(index), MifareCustomIdItem)
@@ -493,6 +498,11 @@ Public Class MifareCustomId
             If Not attr Is Nothing Then
                 ID = CByte(attr.Value)
             End If
+            ' IDモード
+            attr = enk.Attributes("IdMode")
+            If Not attr Is Nothing Then
+                ID_Mode = CType(CInt(attr.Value), IdMode)
+            End If
 
             ' データ読込
             For Each item_xml As XmlNode In enk.ChildNodes
@@ -546,7 +556,7 @@ Public Class MifareCustomId
             ' パラメーター
             mCtrlParam.SerialNumber = value
             mCtrlParam.CtrlCompanyCode = ID_Size
-            ' No IdMode attribute is written or read, so after LoadXml IdMode is always FelicaId.
+            ' A file without the IdMode attribute loads as FelicaId.
             mCtrlParam.IdMode = ID_Mode
             mCtrlParam.IdSize = ID
 
