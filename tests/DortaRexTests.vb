@@ -84,6 +84,7 @@ Public Class DortaRexTests
         Dim lg As New Log With {.LastUpdate = stamp}
         lg.CtrlParam.CtrlCompanyCode = &H12AB
         lg.CtrlParam.IdSize = 16
+        lg.CtrlParam.IdMode = IdMode.MifareCustomId
         lg.CtrlParam.SerialNumber = "SN01"
         lg.Items.Add(New LogItem With {.DateTime = stamp, .Cardid = Id(&HA0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, &HFF),
             .Number = LogNumber.KeyOpen, .CardType = LogCardType.User, .KeyStatus = KeyStatus.Open, .OpenChargeTime = 100,
@@ -97,6 +98,7 @@ Public Class DortaRexTests
             a.OpenChargeVolt, a.CloseChargeVolt, a.CardReadVoltage},
             New Object() {b.DateTime, b.Cardid, b.Number, b.CardType, b.KeyStatus, b.OpenChargeTime, b.CloseChargeTime,
             b.OpenChargeVolt, b.CloseChargeVolt, b.CardReadVoltage})
+        Assert.Equal(IdMode.MifareCustomId, m.CtrlParam.IdMode)
         AssertHeader(m.CtrlParam, m.LastUpdate, &H12AB, 16)
     End Sub
 
@@ -106,6 +108,7 @@ Public Class DortaRexTests
         Dim f As New FelicaCustomId With {.LastUpdate = stamp}
         f.CtrlParam.CtrlCompanyCode = &HAB
         f.CtrlParam.IdSize = 12
+        f.CtrlParam.IdMode = IdMode.FelicaCustomId
         f.CtrlParam.SerialNumber = "SN01"
         f.Items(0) = New FelicaCustomIdItem With {.Service = &H1A8B, .Block = 2, .Offset = 3, .Count = 8}
         f.Items(7) = New FelicaCustomIdItem With {.Service = &HFCB, .Block = 1, .Offset = 5, .Count = 4}
@@ -116,6 +119,7 @@ Public Class DortaRexTests
             Assert.Equal({f.Items(i).Service, f.Items(i).Block, f.Items(i).Offset, f.Items(i).Count},
                          {g.Items(i).Service, g.Items(i).Block, g.Items(i).Offset, g.Items(i).Count})
         Next
+        Assert.Equal(IdMode.FelicaCustomId, g.CtrlParam.IdMode)
         AssertHeader(g.CtrlParam, g.LastUpdate, &HAB, 12)
     End Sub
 

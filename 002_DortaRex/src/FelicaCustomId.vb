@@ -113,6 +113,9 @@ Public Class FelicaCustomId
         ' Comes from CtrlParam, while the CSV header uses the clamped sum of item counts.
         xmlAttr.Value = mCtrlParam.IdSize.ToString()
         root.Attributes.Append(xmlAttr)
+        xmlAttr = xmlDoc.CreateAttribute("IdMode")
+        xmlAttr.Value = CInt(mCtrlParam.IdMode).ToString()
+        root.Attributes.Append(xmlAttr)
 
         For index As Integer = 0 To mItems.Count - 1
             Dim item As FelicaCustomIdItem = mItems.Item(index)
@@ -233,8 +236,8 @@ Public Class FelicaCustomId
         mLastUpdate = dtLastUpdate
     End Sub
     ''' <summary>
-    ''' Missing attributes keep their defaults: serial empty, company code 0, ID size 0, date now.
-    ''' IdMode is always set to FelicaId.
+    ''' Missing attributes keep their defaults: serial empty, company code 0, ID size 0, date now,
+    ''' IdMode FelicaId.
     ''' </summary>
     Public Sub LoadXml(ByVal filename As String)
         Dim item As FelicaCustomIdItem
@@ -268,6 +271,10 @@ Public Class FelicaCustomId
             xmlAttr = node.Attributes("IDSize")
             If xmlAttr IsNot Nothing Then
                 tIdSize = xmlAttr.Value
+            End If
+            xmlAttr = node.Attributes("IdMode")
+            If xmlAttr IsNot Nothing Then
+                tIdMode = CInt(xmlAttr.Value)
             End If
             'extract Fields.
             For Each xmlUIDs In node.ChildNodes

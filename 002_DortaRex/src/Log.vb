@@ -19,6 +19,7 @@ Public Class Log
     Protected Const HeaderSerialNumber As String = "SerialNumber"
     Protected Const HeaderCompanyCode As String = "CompanyCode"
     Protected Const HeaderIdSize As String = "IDSize"
+    Protected Const HeaderIdMode As String = "IdMode"
     Protected Const ParamLogData As String = "LogData"
     Protected Const ParamDateTime As String = "DateTime"
     Protected Const ParamId As String = "ID"
@@ -188,7 +189,7 @@ Public Class Log
     End Sub
     ''' <summary>
     ''' The root element name marks the file type, so LoadXml called with the other type finds
-    ''' no root and fails. IdMode is not written.
+    ''' no root and fails.
     ''' </summary>
     Public Overridable Sub SaveXml(ByVal filename As String, Optional ByVal type As LogFileType = LogFileType.System)
         Dim xmlDoc As New XmlDocument()
@@ -220,6 +221,9 @@ Public Class Log
             xmlRoot.Attributes.Append(xmlAttr)
             xmlAttr = xmlDoc.CreateAttribute(HeaderIdSize)
             xmlAttr.Value = mCtrlParam.IdSize.ToString
+            xmlRoot.Attributes.Append(xmlAttr)
+            xmlAttr = xmlDoc.CreateAttribute(HeaderIdMode)
+            xmlAttr.Value = CInt(mCtrlParam.IdMode).ToString
             xmlRoot.Attributes.Append(xmlAttr)
             xmlDoc.AppendChild(xmlRoot)
 
@@ -418,8 +422,7 @@ Public Class Log
     End Sub
     ''' <summary>
     ''' Follows the same commit-on-success rule as LoadCsv. Missing attributes keep their
-    ''' defaults: LastUpdate becomes the current time, and IdMode always resets to FelicaId
-    ''' because SaveXml never writes it.
+    ''' defaults: LastUpdate becomes the current time, and IdMode becomes FelicaId.
     ''' </summary>
     Public Overridable Sub LoadXml(ByVal filename As String, Optional ByVal type As LogFileType = LogFileType.System)
         Dim xmlDoc As New XmlDocument()
@@ -465,6 +468,10 @@ Public Class Log
                 xmlAttr = xmlRoot.Attributes(HeaderIdSize)
                 If xmlAttr IsNot Nothing Then
                     IdSize = CByte(xmlAttr.Value)
+                End If
+                xmlAttr = xmlRoot.Attributes(HeaderIdMode)
+                If xmlAttr IsNot Nothing Then
+                    IdMode = CType(CInt(xmlAttr.Value), IdMode)
                 End If
             End If
 
