@@ -45,12 +45,12 @@ Public Class DortaRexTests
         Dim file As String = TempFile()
         Dim p As New CtrlParam With {.KeyOpenTime = 7000, .DoorOpenAlarmTime = 12000, .DoorCloseWaitTime = 2500,
             .BuzzerTone = 10, .BuzzVolume = 3, .IdMode = IdMode.FelicaCustomId, .RecordLogType = LogType.Card Or LogType.Door,
-            .SolenoidErrorVolt = 1500, .LedBrightRed = 5, .CardReadErrorVolt = 1200}
+            .SolenoidErrorVolt = 1500, .LedBrightRed = 5, .CardReadErrorVolt = 1200, .LedBlink = 300}
         If xml Then p.SaveXml(file) Else p.SaveCsv(file)
         Dim q As New CtrlParam
         If xml Then q.LoadXml(file) Else q.LoadCsv(file)
         For Each name In {"KeyOpenTime", "DoorOpenAlarmTime", "DoorCloseWaitTime", "BuzzerTone", "BuzzVolume", "IdMode",
-                          "RecordLogType", "SolenoidErrorVolt", "LedBrightRed", "CardReadErrorVolt"}
+                          "RecordLogType", "SolenoidErrorVolt", "LedBrightRed", "CardReadErrorVolt", "LedBlink"}
             Dim pd = TypeDescriptor.GetProperties(p)(name)
             Assert.Equal(pd.GetValue(p), pd.GetValue(q))
         Next

@@ -913,7 +913,7 @@ Public Class CtrlParam
 					Case ParamSolenoidWarningVolt
 						SolenoidWarningVolt = CUShort(infos(1))
 					Case ParamLedBlink
-						LedBlink = CByte(infos(1))
+						LedBlink = CUShort(infos(1))
 					Case ParamLedBrightGreen
 						LedBrightGreen = CByte(infos(1))
 					Case ParamLedBrightRed
@@ -977,7 +977,7 @@ Public Class CtrlParam
 						Case ParamSolenoidWarningVolt
 							SolenoidWarningVolt = CUShort(value.Value)
 						Case ParamLedBlink
-							LedBlink = CByte(value.Value)
+							LedBlink = CUShort(value.Value)
 						Case ParamLedBrightGreen
 							LedBrightGreen = CByte(value.Value)
 						Case ParamLedBrightRed
