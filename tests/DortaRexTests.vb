@@ -217,6 +217,11 @@ Public Class DortaRexTests
         Assert.Equal({&H80, &H10, &H1}, lg.Items.Select(Function(i) CInt(i.Cardid.ToByteArray()(0))))
         bl.ApplySort(TypeDescriptor.GetProperties(GetType(LogItem))("Number"), ListSortDirection.Ascending)
         Assert.Equal({&H1, &H10, &H80}, lg.Items.Select(Function(i) CInt(i.Cardid.ToByteArray()(0))))
+        ' An unset (Nothing) text sorts first.
+        Dim texts As New PropSortBindingList(Of Tuple(Of String))({Tuple.Create("b"), Tuple.Create(Of String)(Nothing), Tuple.Create("a")})
+        bl = texts
+        bl.ApplySort(TypeDescriptor.GetProperties(GetType(Tuple(Of String)))("Item1"), ListSortDirection.Ascending)
+        Assert.Equal({Nothing, "a", "b"}, texts.Select(Function(t) t.Item1))
     End Sub
 
     <Fact>

@@ -61,10 +61,11 @@ Public Class PropSortComparer(Of T)
         Dim oX As Object = GetPropertyValue(x, mProperty.Name)
         Dim oY As Object = GetPropertyValue(y, mProperty.Name)
 
-        parType(0) = oY.GetType
-        ' Uses a CompareTo overload taking the other value's runtime type. If it throws, the pair
-        ' counts as equal. Without such an overload, the ToString texts are compared.
-        Dim mi As MethodInfo = oX.GetType.GetMethod("CompareTo", parType)
+        parType(0) = If(oY Is Nothing, GetType(Object), oY.GetType)
+        ' Uses a CompareTo overload taking the other value's runtime type (Object for Nothing). If
+        ' it throws, the pair counts as equal. Without such an overload, or when the first value is
+        ' Nothing, the texts are compared, Nothing as an empty text.
+        Dim mi As MethodInfo = If(oX Is Nothing, Nothing, oX.GetType.GetMethod("CompareTo", parType))
         If Not mi Is Nothing Then
 
             Try
@@ -76,7 +77,7 @@ Public Class PropSortComparer(Of T)
             End Try
 
         Else
-            ret = oX.ToString.CompareTo(oY.ToString)
+            ret = Convert.ToString(oX).CompareTo(Convert.ToString(oY))
         End If
 
         If mDirection = ListSortDirection.Ascending Then
