@@ -204,6 +204,8 @@ Public Class DortaRexTests
         Assert.Equal("未定義", c.ConvertToString(LogType.None))
         Assert.Equal(LogType.Key, c.ConvertFromString("鍵"))
         Assert.Equal("Mifare カスタムID", TypeDescriptor.GetConverter(GetType(IdMode)).ConvertToString(IdMode.MifareCustomId))
+        ' A composite member (All) is listed only when all its bits are set.
+        Assert.Equal("Class", New EnumDisplayNameConverter(GetType(AttributeTargets)).ConvertToString(AttributeTargets.Class))
     End Sub
 
     <Fact>

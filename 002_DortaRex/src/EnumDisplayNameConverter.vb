@@ -67,9 +67,10 @@ Public Class EnumDisplayNameConverter
                     End If
                 End If
                 For i As Integer = 0 To fields.Length - 1
-                    ' Lists every defined value that shares a bit with value, including composite
-                    ' members. Example: with A=1, B=2 and AB=3, the value 3 gives "A, B, AB".
-                    If (CULng(value) And CULng(fields.GetValue(i))) <> 0UL Then
+                    ' Lists every nonzero defined value whose bits are all set in value, including
+                    ' composite members. Example: with A=1, B=2 and AB=3, the value 3 gives "A, B, AB"
+                    ' and the value 1 gives "A".
+                    If CULng(fields.GetValue(i)) <> 0UL AndAlso (CULng(value) And CULng(fields.GetValue(i))) = CULng(fields.GetValue(i)) Then
                         innerVal = System.[Enum].GetName(EnumType, fields.GetValue(i))
                         If Not innerVal Is Nothing Then
                             Dim field As FieldInfo = EnumType.GetField(innerVal)
