@@ -372,9 +372,9 @@ Public Class MifareCustomId
             'Mifareカスタム
             item = New MifareCustomIdItem
 
-            ' A line with fewer than four fields is skipped without being counted, which leads to
+            ' A line with fewer than five fields is skipped without being counted, which leads to
             ' the count mismatch below.
-            If lines.Length >= 4 Then
+            If lines.Length >= 5 Then
                 'ブロック
                 item.Block = CByte(lines(0))
                 'オフセット
