@@ -298,114 +298,115 @@ Public Class MifareCustomId
         value = String.Empty
 
         Dim reader As StreamReader = New StreamReader(filename, System.Text.Encoding.Default)
-
-        ' ヘッダー
-        separator(0) = CChar(",")
-        lines = reader.ReadLine().Split(separator)
-
-        ' 空白除去
-        For i = 0 To lines.Length - 1
-            ' Fields are trimmed so spaces around commas do not break the conversions. Company
-            ' code and mode are parsed as hex, where Convert accepts the 0x prefix SaveCsv writes.
-            lines(i) = lines(i).Trim()
-        Next
-
-        ' アイテム数取得
-        idCount = 0
-
-        ' 情報取得
-        If lines.Length >= 11 Then
-            ' アイテム数
-            idCount = Convert.ToInt16(lines(0))
-            ' 会社コード
-            ID_Size = Convert.ToUInt16(lines(2), MaximumIdSize)
-            ' IDモード
-            ID_Mode = CType(Convert.ToUInt16(lines(3), MaximumIdSize), IdMode)
-            ' ID長
-            ID = CInt(lines(4))
-
-            ' 更新日時用データ
-            Dim year As Integer = CInt(lines(5))
-            Dim month As Integer = CInt(lines(6))
-            Dim day As Integer = CInt(lines(7))
-            Dim hour As Integer = CInt(lines(8))
-            Dim minute As Integer = CInt(lines(9))
-            ' A month, day or time out of range makes the DateTime constructor throw before any
-            ' field of this object is changed.
-            Dim second As Integer = CInt(lines(10))
-
-            ' 最終更新日
-            lastupdate = New DateTime(year, month, day, hour, minute, second)
-        End If
-
-        ' シリアル
-        lines = reader.ReadLine().Split(separator)
-        ' 空白除去
-        For i = 0 To lines.Length - 1
-            lines(i) = lines(i).Trim()
-        Next
-        ' A blank serial line still splits into one empty field, so value becomes an empty string.
-        If lines.Length >= 1 Then
-            ' value文字列取得
-            value = lines(0)
-        End If
-
-        ' 区切り線 "----------------" 読み飛ばし
-        reader.ReadLine()
-
-        ' データ作成
-        list = New List(Of MifareCustomIdItem)
-
-        ' データ読込
-        While idCount > 0
-            ' Reading stops at end of file or once idCount records are collected. Further lines
-            ' are ignored.
-            If reader.EndOfStream = True Then
-                Exit While
-            End If
-            If list.Count = idCount Then
-                Exit While
-            End If
-
+        Try
+            ' ヘッダー
+            separator(0) = CChar(",")
             lines = reader.ReadLine().Split(separator)
 
-            'Mifareカスタム
-            item = New MifareCustomIdItem
+            ' 空白除去
+            For i = 0 To lines.Length - 1
+                ' Fields are trimmed so spaces around commas do not break the conversions. Company
+                ' code and mode are parsed as hex, where Convert accepts the 0x prefix SaveCsv writes.
+                lines(i) = lines(i).Trim()
+            Next
 
-            ' A line with fewer than five fields is skipped without being counted, which leads to
-            ' the count mismatch below.
-            If lines.Length >= 5 Then
-                'ブロック
-                item.Block = CByte(lines(0))
-                'オフセット
-                item.Offset = CByte(lines(1))
-                'カウント
-                item.Count = CByte(lines(2))
-                '認証方式
-                item.AuthMode = CType(CByte(lines(3)), MifareAuthMode)
+            ' アイテム数取得
+            idCount = 0
 
-                '認証キー
-                ReDim Key(MifareKey.KeySize - 1)
-                ' Key was just reallocated, so a key field that fails the check below leaves six
-                ' zero bytes rather than the previous record's key.
-                KeyStr = lines(4).Trim()
-                If KeyStr.Length >= 14 AndAlso KeyStr.StartsWith("0x") Then
-                    For i = 0 To 5
-                        ' Bytes are taken two hex digits at a time after the 0x, so 0x0102030405FF
-                        ' gives 01, 02, 03, 04, 05, FF. Characters past the 14th are ignored.
-                        Key(i) = Convert.ToByte(KeyStr.Substring((i * 2) + 2, 2), MaximumIdSize)
-                    Next
-                End If
-                '認証キー
-                item.AuthKey = New MifareKey(Key)
+            ' 情報取得
+            If lines.Length >= 11 Then
+                ' アイテム数
+                idCount = Convert.ToInt16(lines(0))
+                ' 会社コード
+                ID_Size = Convert.ToUInt16(lines(2), MaximumIdSize)
+                ' IDモード
+                ID_Mode = CType(Convert.ToUInt16(lines(3), MaximumIdSize), IdMode)
+                ' ID長
+                ID = CInt(lines(4))
 
-                ' リストに追加
-                list.Add(item)
+                ' 更新日時用データ
+                Dim year As Integer = CInt(lines(5))
+                Dim month As Integer = CInt(lines(6))
+                Dim day As Integer = CInt(lines(7))
+                Dim hour As Integer = CInt(lines(8))
+                Dim minute As Integer = CInt(lines(9))
+                ' A month, day or time out of range makes the DateTime constructor throw before any
+                ' field of this object is changed.
+                Dim second As Integer = CInt(lines(10))
+
+                ' 最終更新日
+                lastupdate = New DateTime(year, month, day, hour, minute, second)
             End If
-        End While
 
-        ' ファイル終了
-        reader.Close()
+            ' シリアル
+            lines = reader.ReadLine().Split(separator)
+            ' 空白除去
+            For i = 0 To lines.Length - 1
+                lines(i) = lines(i).Trim()
+            Next
+            ' A blank serial line still splits into one empty field, so value becomes an empty string.
+            If lines.Length >= 1 Then
+                ' value文字列取得
+                value = lines(0)
+            End If
+
+            ' 区切り線 "----------------" 読み飛ばし
+            reader.ReadLine()
+
+            ' データ作成
+            list = New List(Of MifareCustomIdItem)
+
+            ' データ読込
+            While idCount > 0
+                ' Reading stops at end of file or once idCount records are collected. Further lines
+                ' are ignored.
+                If reader.EndOfStream = True Then
+                    Exit While
+                End If
+                If list.Count = idCount Then
+                    Exit While
+                End If
+
+                lines = reader.ReadLine().Split(separator)
+
+                'Mifareカスタム
+                item = New MifareCustomIdItem
+
+                ' A line with fewer than five fields is skipped without being counted, which leads to
+                ' the count mismatch below.
+                If lines.Length >= 5 Then
+                    'ブロック
+                    item.Block = CByte(lines(0))
+                    'オフセット
+                    item.Offset = CByte(lines(1))
+                    'カウント
+                    item.Count = CByte(lines(2))
+                    '認証方式
+                    item.AuthMode = CType(CByte(lines(3)), MifareAuthMode)
+
+                    '認証キー
+                    ReDim Key(MifareKey.KeySize - 1)
+                    ' Key was just reallocated, so a key field that fails the check below leaves six
+                    ' zero bytes rather than the previous record's key.
+                    KeyStr = lines(4).Trim()
+                    If KeyStr.Length >= 14 AndAlso KeyStr.StartsWith("0x") Then
+                        For i = 0 To 5
+                            ' Bytes are taken two hex digits at a time after the 0x, so 0x0102030405FF
+                            ' gives 01, 02, 03, 04, 05, FF. Characters past the 14th are ignored.
+                            Key(i) = Convert.ToByte(KeyStr.Substring((i * 2) + 2, 2), MaximumIdSize)
+                        Next
+                    End If
+                    '認証キー
+                    item.AuthKey = New MifareKey(Key)
+
+                    ' リストに追加
+                    list.Add(item)
+                End If
+            End While
+        Finally
+            ' ファイル終了
+            reader.Close()
+        End Try
 
         ' 問題があったら諦める
         If idCount <> list.Count Then
