@@ -161,60 +161,63 @@ Public Class FelicaCustomId
         Dim fr As New System.IO.StreamReader(filename, System.Text.Encoding.Default)
         Dim c(0) As Char
         Dim count As Integer
-        c(0) = ","
-        'key
-        str = fr.ReadLine
-        buff = str.Split(c)
-        For index As Integer = 0 To buff.Length - 1
-            buff(index) = buff(index).Trim
-        Next
-        count = 0
-        ' If the header has fewer than 11 fields, count stays 0. The load then succeeds with eight
-        ' empty items, FelicaId mode and LastUpdate set to now.
-        If buff.Length >= 11 Then
-            count = Convert.ToInt16(buff(0))
-            ctrlCompanyCode = Convert.ToUInt16(buff(2), 16)
-            ' Parsed as hex to match the X2 format in SaveCsv.
-            tIdMode = Convert.ToUInt16(buff(3), 16)
-            tIdSize = buff(4)
-            Dim year As Integer = buff(5)
-            Dim month As Integer = buff(6)
-            Dim day As Integer = buff(7)
-            Dim hour As Integer = buff(8)
-            Dim min As Integer = buff(9)
-            Dim sec As Integer = buff(10)
-            dtLastUpdate = New DateTime(year, month, day, hour, min, sec)
-        End If
-        'serial
-        str = fr.ReadLine
-        buff = str.Split(c)
-        For index As Integer = 0 To buff.Length - 1
-            buff(index) = buff(index).Trim
-        Next
-        If buff.Length >= 1 Then
-            serial = buff(0)
-        End If
-        'sep
-        str = fr.ReadLine
         Dim lst As New List(Of FelicaCustomIdItem)
-        'items
-        If count > 0 Then
-            ' Stops after count items, so any later lines are ignored. Lines with fewer than four
-            ' fields are skipped, which makes the count check below fail.
-            While Not fr.EndOfStream AndAlso lst.Count < count
-                str = fr.ReadLine
-                item = New FelicaCustomIdItem
-                buff = str.Split(c)
-                If buff.Length >= 4 Then
-                    item.Service = Convert.ToUInt16(buff(0), 16)
-                    item.Block = buff(1)
-                    item.Offset = buff(2)
-                    item.Count = buff(3)
-                    lst.Add(item)
-                End If
-            End While
-        End If
-        fr.Close()
+        c(0) = ","
+        Try
+            'key
+            str = fr.ReadLine
+            buff = str.Split(c)
+            For index As Integer = 0 To buff.Length - 1
+                buff(index) = buff(index).Trim
+            Next
+            count = 0
+            ' If the header has fewer than 11 fields, count stays 0. The load then succeeds with eight
+            ' empty items, FelicaId mode and LastUpdate set to now.
+            If buff.Length >= 11 Then
+                count = Convert.ToInt16(buff(0))
+                ctrlCompanyCode = Convert.ToUInt16(buff(2), 16)
+                ' Parsed as hex to match the X2 format in SaveCsv.
+                tIdMode = Convert.ToUInt16(buff(3), 16)
+                tIdSize = buff(4)
+                Dim year As Integer = buff(5)
+                Dim month As Integer = buff(6)
+                Dim day As Integer = buff(7)
+                Dim hour As Integer = buff(8)
+                Dim min As Integer = buff(9)
+                Dim sec As Integer = buff(10)
+                dtLastUpdate = New DateTime(year, month, day, hour, min, sec)
+            End If
+            'serial
+            str = fr.ReadLine
+            buff = str.Split(c)
+            For index As Integer = 0 To buff.Length - 1
+                buff(index) = buff(index).Trim
+            Next
+            If buff.Length >= 1 Then
+                serial = buff(0)
+            End If
+            'sep
+            str = fr.ReadLine
+            'items
+            If count > 0 Then
+                ' Stops after count items, so any later lines are ignored. Lines with fewer than four
+                ' fields are skipped, which makes the count check below fail.
+                While Not fr.EndOfStream AndAlso lst.Count < count
+                    str = fr.ReadLine
+                    item = New FelicaCustomIdItem
+                    buff = str.Split(c)
+                    If buff.Length >= 4 Then
+                        item.Service = Convert.ToUInt16(buff(0), 16)
+                        item.Block = buff(1)
+                        item.Offset = buff(2)
+                        item.Count = buff(3)
+                        lst.Add(item)
+                    End If
+                End While
+            End If
+        Finally
+            fr.Close()
+        End Try
         'add items
         If count <> lst.Count Then
             Throw NewFileFormatException()
