@@ -836,96 +836,98 @@ Public Class CtrlParam
 		Dim sepChar(0) As Char
 		Dim sr As StreamReader = New StreamReader(filename, System.Text.Encoding.Default)
 		sepChar(0) = ","c
-
-		line = sr.ReadLine
-
-		Dim fileType As CtrlParamFileType = CtrlParamFileType.None
-		' An empty file leaves line as Nothing, and Split then throws NullReferenceException
-		' before the type check.
-		infos = line.Split(sepChar)
-		If infos.Length >= 2 Then
-			' With base 16, Convert.ToUInt16 accepts the "0x" prefix that SaveCsv writes, so
-			' "0x0001" gives 1. Text that is not hex throws FormatException, not
-			' FileFormatException.
-			Dim val As UInt16 = Convert.ToUInt16(infos(1), 16)
-			' val must stay UInt16, because Enum.IsDefined throws ArgumentException when the
-			' value's type differs from the enum's underlying type.
-			If System.Enum.IsDefined(GetType(CtrlParamFileType), val) Then
-				fileType = CType(val, CtrlParamFileType)
-			End If
-		End If
-
-		' Only a file whose second header field parses as CtrlParamFileType.System is accepted. A
-		' missing field, an undefined number such as 0x0003, or the User type all end here with
-		' FileFormatException.
-		If fileType <> CtrlParamFileType.System Then
-			Throw NewFileFormatException()
-		End If
-
-		' Skips the serial-number line and the separator line, so the serial number is not
-		' restored from the file.
-		line = sr.ReadLine
-		line = sr.ReadLine
-
-		' After the type line, the serial-number line and the separator line, the fourth line must
-		' equal HeaderName exactly. Otherwise loading stops with FileFormatException before any
-		' parameter is read.
-		Dim header As String = sr.ReadLine
-		If header <> HeaderName Then
-			Throw NewFileFormatException()
-		End If
-
-		Do While sr.EndOfStream = False
+		Try
 			line = sr.ReadLine
+
+			Dim fileType As CtrlParamFileType = CtrlParamFileType.None
+			' An empty file leaves line as Nothing, and Split then throws NullReferenceException
+			' before the type check.
 			infos = line.Split(sepChar)
 			If infos.Length >= 2 Then
-				For i As Integer = 0 To infos.Length - 1
-					' Trimming lets a line such as "KeyOpenTime , 8000" match its name and parse.
-					infos(i) = infos(i).Trim
-				Next
-				' Only these sixteen settable parameters are restored. Identification values that
-				' SaveCsv writes (model, versions, serial number, card ID, company code, BIOS and
-				' PIC) fall through and are ignored, as are unknown names.
-				Select Case infos(0)
-					Case ParamBatteryAlarmValue
-						' Every value goes through its property setter, so the range checks apply
-						' while loading. A rejected value throws partway through the file, and the
-						' parameters assigned before it keep their new values.
-						BatteryAlarmValue = CByte(infos(1))
-					Case ParamBuzzVolume
-						BuzzVolume = CByte(infos(1))
-					Case ParamIdMode
-						IdMode = CInt(infos(1))
-					Case ParamKeyOpenTime
-						KeyOpenTime = CUShort(infos(1))
-					Case ParamDoorOpenAlarmTime
-						DoorOpenAlarmTime = CUShort(infos(1))
-					Case ParamRecordLogType
-						RecordLogType = CByte(CInt(infos(1)))
-					Case ParamDoorCloseWaitTime
-						DoorCloseWaitTime = CUInt(infos(1))
-					Case ParamSolenoidErrorTime
-						SolenoidErrorTime = CUShort(infos(1))
-					Case ParamSolenoidErrorVolt
-						SolenoidErrorVolt = CUShort(infos(1))
-					Case ParamSolenoidWarningTime
-						SolenoidWarningTime = CUShort(infos(1))
-					Case ParamSolenoidWarningVolt
-						SolenoidWarningVolt = CUShort(infos(1))
-					Case ParamLedBlink
-						LedBlink = CUShort(infos(1))
-					Case ParamLedBrightGreen
-						LedBrightGreen = CByte(infos(1))
-					Case ParamLedBrightRed
-						LedBrightRed = CByte(infos(1))
-					Case ParamBuzzerTone
-						BuzzerTone = CByte(infos(1))
-					Case ParamCardReadErrorVolt
-						CardReadErrorVolt = CUShort(infos(1))
-				End Select
+				' With base 16, Convert.ToUInt16 accepts the "0x" prefix that SaveCsv writes, so
+				' "0x0001" gives 1. Text that is not hex throws FormatException, not
+				' FileFormatException.
+				Dim val As UInt16 = Convert.ToUInt16(infos(1), 16)
+				' val must stay UInt16, because Enum.IsDefined throws ArgumentException when the
+				' value's type differs from the enum's underlying type.
+				If System.Enum.IsDefined(GetType(CtrlParamFileType), val) Then
+					fileType = CType(val, CtrlParamFileType)
+				End If
 			End If
-		Loop
-		sr.Close()
+
+			' Only a file whose second header field parses as CtrlParamFileType.System is accepted. A
+			' missing field, an undefined number such as 0x0003, or the User type all end here with
+			' FileFormatException.
+			If fileType <> CtrlParamFileType.System Then
+				Throw NewFileFormatException()
+			End If
+
+			' Skips the serial-number line and the separator line, so the serial number is not
+			' restored from the file.
+			line = sr.ReadLine
+			line = sr.ReadLine
+
+			' After the type line, the serial-number line and the separator line, the fourth line must
+			' equal HeaderName exactly. Otherwise loading stops with FileFormatException before any
+			' parameter is read.
+			Dim header As String = sr.ReadLine
+			If header <> HeaderName Then
+				Throw NewFileFormatException()
+			End If
+
+			Do While sr.EndOfStream = False
+				line = sr.ReadLine
+				infos = line.Split(sepChar)
+				If infos.Length >= 2 Then
+					For i As Integer = 0 To infos.Length - 1
+						' Trimming lets a line such as "KeyOpenTime , 8000" match its name and parse.
+						infos(i) = infos(i).Trim
+					Next
+					' Only these sixteen settable parameters are restored. Identification values that
+					' SaveCsv writes (model, versions, serial number, card ID, company code, BIOS and
+					' PIC) fall through and are ignored, as are unknown names.
+					Select Case infos(0)
+						Case ParamBatteryAlarmValue
+							' Every value goes through its property setter, so the range checks apply
+							' while loading. A rejected value throws partway through the file, and the
+							' parameters assigned before it keep their new values.
+							BatteryAlarmValue = CByte(infos(1))
+						Case ParamBuzzVolume
+							BuzzVolume = CByte(infos(1))
+						Case ParamIdMode
+							IdMode = CInt(infos(1))
+						Case ParamKeyOpenTime
+							KeyOpenTime = CUShort(infos(1))
+						Case ParamDoorOpenAlarmTime
+							DoorOpenAlarmTime = CUShort(infos(1))
+						Case ParamRecordLogType
+							RecordLogType = CByte(CInt(infos(1)))
+						Case ParamDoorCloseWaitTime
+							DoorCloseWaitTime = CUInt(infos(1))
+						Case ParamSolenoidErrorTime
+							SolenoidErrorTime = CUShort(infos(1))
+						Case ParamSolenoidErrorVolt
+							SolenoidErrorVolt = CUShort(infos(1))
+						Case ParamSolenoidWarningTime
+							SolenoidWarningTime = CUShort(infos(1))
+						Case ParamSolenoidWarningVolt
+							SolenoidWarningVolt = CUShort(infos(1))
+						Case ParamLedBlink
+							LedBlink = CUShort(infos(1))
+						Case ParamLedBrightGreen
+							LedBrightGreen = CByte(infos(1))
+						Case ParamLedBrightRed
+							LedBrightRed = CByte(infos(1))
+						Case ParamBuzzerTone
+							BuzzerTone = CByte(infos(1))
+						Case ParamCardReadErrorVolt
+							CardReadErrorVolt = CUShort(infos(1))
+					End Select
+				End If
+			Loop
+		Finally
+			sr.Close()
+		End Try
 	End Sub
 
 	''' <summary>パラメーターをXML形式のファイルから読み込みます。</summary>
