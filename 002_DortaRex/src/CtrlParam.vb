@@ -146,8 +146,8 @@ Public Class CtrlParam
 			Return mBuzzerTone
 		End Get
 		Set(ByVal value As Byte)
-			' Accepts 1 through 72. The check uses <=, so 0 throws as well as anything above 72.
-			If value <= MinBuzzerTone OrElse value > MaxBuzzerTone Then
+			' Accepts 0 through 72.
+			If value < MinBuzzerTone OrElse value > MaxBuzzerTone Then
 				Throw New ArgumentOutOfRangeException("ブザー音程", String.Format("{0}～{1}の範囲で入力してください。", _
 					MinBuzzerTone, MaxBuzzerTone))
 			End If
