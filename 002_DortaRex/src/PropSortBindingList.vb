@@ -42,7 +42,7 @@ Public Class PropSortBindingList(Of T)
 
         mSortDirection = direction
         mSortProperty = prop
-        OnListChanged(New ListChangedEventArgs(ListChangedType.ItemMoved, prop))
+        OnListChanged(New ListChangedEventArgs(ListChangedType.Reset, -1))
     End Sub
 
 
