@@ -384,7 +384,9 @@ Public Class UserId
       End If
       attr = node.Attributes(HeaderIdSize)
       If attr IsNot Nothing Then
-        cs = CInt(attr.Value)
+        ' CByte throws outside 0 to 255 before anything is replaced, and the catch below reports
+        ' that as FileFormatException.
+        cs = CByte(attr.Value)
       End If
       ' Only Userid children are read; other children are ignored.
       For Each nitem As System.Xml.XmlNode In node.ChildNodes
@@ -429,7 +431,6 @@ Public Class UserId
       mCtrlParam.CtrlCompanyCode = cc
       mCtrlParam.SerialNumber = sn
       mCtrlParam.IdMode = ct
-      ' CByte throws outside 0 to 255, and the catch below reports that as FileFormatException.
       mCtrlParam.IdSize = CByte(cs)
       mLastUpdate = dt
     Catch ex As UserId.FileFormatException
