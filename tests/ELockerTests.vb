@@ -125,6 +125,7 @@ Public Class ELockerTests
     <Theory, InlineData("\003\010", 1), InlineData("\004\007", 1), InlineData("", 2)>
     Public Sub BadRepliesAreAskedForAgain(ByVal frameEnd As String, ByVal nacks As Integer)
         Dim script As String = Path.Combine(mDir, "locker.sh")
+        ' After the 12-byte request: ACK, then STX, type 1, length 4, command 1, error 0, ETX and BCC 07.
         File.WriteAllText(script, "head -c 12 >/dev/null; printf '\006\002\001\000\004\000\001\000\000" & frameEnd &
             "'; head -c " & nacks & " >/dev/null; printf '\002\001\000\004\000\001\000\000\003\007'; cat >/dev/null")
         StartLocker("sh " & script)
