@@ -46,7 +46,7 @@ Friend Module Constants
     '<BINDING_UserInfoReg>ユーザーＩＤと登録者情報の対応表の範囲
     Public constDateBase As DateTime = New DateTime(2000, 1, 1, 0, 0, 0)                                                                        '基準日時(00/01/01 0:0:0)
     ''' <summary>
-    ''' These are fields, not Const: a DateTime cannot be a Const, so they are assigned at initialisation.
+    ''' These are fields, not Const, assigned at initialisation.
     ''' </summary>
     Public constDateLimit As DateTime = New DateTime(2099, 12, 31, 23, 59, 59)                                                                       '制限日時(99/12/31 23:59:59)
     '</BINDING_UserInfoReg>
