@@ -91,49 +91,49 @@ Public Class SecResponse
                             ' Each code replaces the header view only when the reply is at
                             ' least as long as that code's layout; otherwise the view set just
                             ' above stays.
-                            Case 0
+                            Case SecCommandBuilder.CertificateCommand.Pass1
                                 ' GetchallengeRep1
                                 If cmd.Length >= Marshal.SizeOf(GetType(CertificateResponse_Pass1)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(CertificateResponse_Pass1)), CertificateResponse_Pass1)
                                 End If
-                            Case 1
+                            Case SecCommandBuilder.CertificateCommand.Pass2
                                 ' GetchallengeRep2
                                 If cmd.Length >= Marshal.SizeOf(GetType(CertificateResponse_Pass2)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(CertificateResponse_Pass2)), CertificateResponse_Pass2)
                                 End If
-                            Case 2
+                            Case SecCommandBuilder.CertificateCommand.SetCryptMode
                                 ' SetCrptMode
                                 If cmd.Length >= Marshal.SizeOf(GetType(CertificateResponse_SetCryptMode)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(CertificateResponse_SetCryptMode)), CertificateResponse_SetCryptMode)
                                 End If
-                            Case 3
+                            Case SecCommandBuilder.CertificateCommand.GetCryptMode
                                 ' GetCrptMode
                                 If cmd.Length >= Marshal.SizeOf(GetType(CertificateResponse_GetCryptMode)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(CertificateResponse_GetCryptMode)), CertificateResponse_GetCryptMode)
                                 End If
-                            Case 16
+                            Case SecCommandBuilder.CertificateCommand.VendorPass1
                                 ' GetchallengeVendorRep1
                                 If cmd.Length >= Marshal.SizeOf(GetType(CertificateResponse_VendorPass1)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(CertificateResponse_VendorPass1)), CertificateResponse_VendorPass1)
                                 End If
-                            Case 17
+                            Case SecCommandBuilder.CertificateCommand.VendorPass2
                                 ' GetchallengeVendorRep2
                                 If cmd.Length >= Marshal.SizeOf(GetType(CertificateResponse_VendorPass2)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(CertificateResponse_VendorPass2)), CertificateResponse_VendorPass2)
                                 End If
-                            Case 19
+                            Case SecCommandBuilder.CertificateCommand.VendorSetCryptMode
                                 ' VendorSetCrptMode
                                 If cmd.Length >= Marshal.SizeOf(GetType(CertificateResponse_VendorSetCtyptMode)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(CertificateResponse_VendorSetCtyptMode)), CertificateResponse_VendorSetCtyptMode)
                                 End If
-                            Case 20
+                            Case SecCommandBuilder.CertificateCommand.VendorGetCryptMode
                                 ' GetVendorAuth
                                 If cmd.Length >= Marshal.SizeOf(GetType(CertificateResponse_VendorGetCryptMode)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(CertificateResponse_VendorGetCryptMode)), CertificateResponse_VendorGetCryptMode)
                                 End If
                             ' Code 18 is listed after 20. Select Case matches by value, so the
                             ' listing order has no effect here.
-                            Case 18
+                            Case SecCommandBuilder.CertificateCommand.VendorClearCryptMode
                                 ' ClearVendorAuth
                                 If cmd.Length >= Marshal.SizeOf(GetType(CertificateResponse_VendorClearCryptMode)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(CertificateResponse_VendorClearCryptMode)), CertificateResponse_VendorClearCryptMode)
@@ -148,42 +148,42 @@ Public Class SecResponse
                         Me.mCommand = tmp
                         ' コマンドコードで分岐その2
                         Select Case tmp.Command
-                            Case 0
+                            Case SecCommandBuilder.VendorCommand.ClearParamAll
                                 ' RequestClearParamAll
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_ClearParamAll)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_ClearParamAll)), VendorResponse_ClearParamAll)
                                 End If
-                            Case 1
+                            Case SecCommandBuilder.VendorCommand.ClearCtrlParam
                                 ' ClearCtrlParam
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_ClearCtrlParam)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_ClearCtrlParam)), VendorResponse_ClearCtrlParam)
                                 End If
-                            Case 2
+                            Case SecCommandBuilder.VendorCommand.ClearUserLog
                                 ' RequestClearUserLog
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_ClearUserLog)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_ClearUserLog)), VendorResponse_ClearUserLog)
                                 End If
-                            Case 3
+                            Case SecCommandBuilder.VendorCommand.ClearUserIdAll
                                 ' RequestClearUserIdAll
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_ClearUserIdAll)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_ClearUserIdAll)), VendorResponse_ClearUserIdAll)
                                 End If
-                            Case 4
+                            Case SecCommandBuilder.VendorCommand.SetSerialNumber
                                 ' RequestSetSerialNumber
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_SetSerialNumber)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_SetSerialNumber)), VendorResponse_SetSerialNumber)
                                 End If
                             ' Code 5 needs 20 bytes: the header plus the 16-byte SerialNumber.
-                            Case 5
+                            Case SecCommandBuilder.VendorCommand.GetSerialNumber
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_GetSerialNumber)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_GetSerialNumber)), VendorResponse_GetSerialNumber)
                                 End If
-                            Case 6
+                            Case SecCommandBuilder.VendorCommand.SetDateAndTime
                                 ' RequestSetDateAndTime
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_SetDateAndTime)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_SetDateAndTime)), VendorResponse_SetDateAndTime)
                                 End If
-                            Case 7
+                            Case SecCommandBuilder.VendorCommand.GetDateAndTime
                                 ' RequestGetDateAndTime
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_GetDateAndTime)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_GetDateAndTime)), VendorResponse_GetDateAndTime)
@@ -193,7 +193,7 @@ Public Class SecResponse
                             ' also long enough for the short layout, so testing the short one
                             ' first would always match and drop the extra fields. An 8-byte or
                             ' longer reply gives OpenKey2, and 4 to 7 bytes give OpenKey.
-                            Case 8
+                            Case SecCommandBuilder.VendorCommand.OpenKey
                                 ' OpenKey2
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_OpenKey2)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_OpenKey2)), VendorResponse_OpenKey2)
@@ -203,7 +203,7 @@ Public Class SecResponse
                                     End If
                                 End If
                             ' 8 or more bytes give CloseKey2, and 4 to 7 bytes give CloseKey.
-                            Case 9
+                            Case SecCommandBuilder.VendorCommand.CloseKey
                                 ' CloseKey2
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_CloseKey2)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_CloseKey2)), VendorResponse_CloseKey2)
@@ -214,7 +214,7 @@ Public Class SecResponse
                                 End If
                             ' 34 or more bytes give GetVersion2, 24 to 33 give GetVersion, and
                             ' fewer leave only the header view.
-                            Case 10
+                            Case SecCommandBuilder.VendorCommand.GetVersion
                                 ' GetVersion2
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_GetVersion2)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_GetVersion2)), VendorResponse_GetVersion2)
@@ -225,7 +225,7 @@ Public Class SecResponse
                                 End If
                             ' 54 or more bytes give GetCardInfo2, 43 to 53 give GetCardInfo,
                             ' and fewer leave only the header view.
-                            Case 11
+                            Case SecCommandBuilder.VendorCommand.GetCardInfo
                                 ' GetCardInfo2
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_GetCardInfo2)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_GetCardInfo2)), VendorResponse_GetCardInfo2)
@@ -234,39 +234,39 @@ Public Class SecResponse
                                         Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_GetCardInfo)), VendorResponse_GetCardInfo)
                                     End If
                                 End If
-                            Case 12
+                            Case SecCommandBuilder.VendorCommand.Status
                                 ' GetStatus
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_Status)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_Status)), VendorResponse_Status)
                                 End If
-                            Case 13
+                            Case SecCommandBuilder.VendorCommand.ClearRegist
                                 ' RequestClearRegist
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_ClearRegist)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_ClearRegist)), VendorResponse_ClearRegist)
                                 End If
-                            Case 14
+                            Case SecCommandBuilder.VendorCommand.SetFelicaCustomIdParam
                                 ' RequestSetFelicaCustomId
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_SetFelicaCustomId)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_SetFelicaCustomId)), VendorResponse_SetFelicaCustomId)
                                 End If
-                            Case 15
+                            Case SecCommandBuilder.VendorCommand.GetFelicaCustomIdParam
                                 ' GetFelicaCustomId
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_GetFelicaCustomId)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_GetFelicaCustomId)), VendorResponse_GetFelicaCustomId)
                                 End If
-                            Case 16
+                            Case SecCommandBuilder.VendorCommand.ClearFelicaCustomIdParam
                                 ' ClearFelicaCustomId
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_ClearFelicaCustomId)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_ClearFelicaCustomId)), VendorResponse_ClearFelicaCustomId)
                                 End If
-                            Case 17
+                            Case SecCommandBuilder.VendorCommand.SetUserId
                                 ' SetUserId
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_SetUserId)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_SetUserId)), VendorResponse_SetUserId)
                                 End If
                             ' 37 or more bytes give GetUserId2, 21 to 36 give GetUserId, and
                             ' fewer leave only the header view.
-                            Case 18
+                            Case SecCommandBuilder.VendorCommand.GetUserId
                                 'GetUserId2
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_GetUserId2)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_GetUserId2)), VendorResponse_GetUserId2)
@@ -275,7 +275,7 @@ Public Class SecResponse
                                         Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_GetUserId)), VendorResponse_GetUserId)
                                     End If
                                 End If
-                            Case 19
+                            Case SecCommandBuilder.VendorCommand.ClearUserId
                                 ' ClearUserId
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_ClearUserId)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_ClearUserId)), VendorResponse_ClearUserId)
@@ -283,7 +283,7 @@ Public Class SecResponse
                             ' Three steps, longest first. 38 or more bytes give GetVendorLog3,
                             ' 36 or 37 give GetVendorLog2, 32 to 35 give GetVendorLog, and
                             ' under 32 leave the header view.
-                            Case 20
+                            Case SecCommandBuilder.VendorCommand.GetVendorLog
                                 'GetVendorLog3
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_GetVendorLog3)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_GetVendorLog3)), VendorResponse_GetVendorLog3)
@@ -296,57 +296,53 @@ Public Class SecResponse
                                         End If
                                     End If
                                 End If
-                            Case 21
+                            Case SecCommandBuilder.VendorCommand.ClearVendorLog
                                 ' ClearVendorLog
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_ClearVendorLog)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_ClearVendorLog)), VendorResponse_ClearVendorLog)
                                 End If
-                            Case 22
+                            Case SecCommandBuilder.VendorCommand.SetMifareCustomId
                                 ' SetMifareCustomId
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_SetMifareCustomId)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_SetMifareCustomId)), VendorResponse_SetMifareCustomId)
                                 End If
-                            Case 23
+                            Case SecCommandBuilder.VendorCommand.GetMifareCustomId
                                 ' GetMifareCustomId
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_GetMifareCustomId)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_GetMifareCustomId)), VendorResponse_GetMifareCustomId)
                                 End If
-                            Case 24
+                            Case SecCommandBuilder.VendorCommand.ClearMifareCustomId
                                 ' ClearMifareCustomId
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_ClearMifareCustomId)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_ClearMifareCustomId)), VendorResponse_ClearMifareCustomId)
                                 End If
-                            ' &HFFFF is the Integer 65535, the largest UInt16 value, so it
-                            ' matches the unsigned code. It is not read as -1.
-                            Case &HFFFF
+                            Case SecCommandBuilder.VendorCommand.UpdateFirmware
                                 ' UpdateFirmware
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_UpdateFirmware)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_UpdateFirmware)), VendorResponse_UpdateFirmware)
                                 End If
-                            ' &H1000 and &H1001 are 4096 and 4097. SetParam needs 6 bytes and
-                            ' GetParam needs 10.
-                            Case &H1000
+                            ' SetParam needs 6 bytes and GetParam needs 10.
+                            Case SecCommandBuilder.VendorCommand.SetParam
                                 ' SetParam
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_SetParam)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_SetParam)), VendorResponse_SetParam)
                                 End If
-                            Case &H1001
+                            Case SecCommandBuilder.VendorCommand.GetParam
                                 ' GetParam
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_GetParam)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_GetParam)), VendorResponse_GetParam)
                                 End If
-                            ' &H19, &H1A and &H1B are 25, 26 and 27, directly after code 24.
-                            Case &H19
+                            Case SecCommandBuilder.VendorCommand.TestLed
                                 ' TestLed
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_TestLed)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_TestLed)), VendorResponse_TestLed)
                                 End If
-                            Case &H1A
+                            Case SecCommandBuilder.VendorCommand.TestBuzzer
                                 ' TestBuzzer
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_TestBuzzer)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_TestBuzzer)), VendorResponse_TestBuzzer)
                                 End If
-                            Case &H1B
+                            Case SecCommandBuilder.VendorCommand.LateralCommand
                                 ' LateralCommand
                                 If cmd.Length >= Marshal.SizeOf(GetType(VendorResponse_LateralCommand)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(VendorResponse_LateralCommand)), VendorResponse_LateralCommand)
@@ -362,24 +358,24 @@ Public Class SecResponse
                         Me.mCommand = tmp
                         ' コマンドコードで分岐その2
                         Select Case tmp.Command
-                            Case 0
+                            Case SecCommandBuilder.UserCommand.Status
                                 ' RequestStatus
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_Status)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_Status)), UserResponse_Status)
                                 End If
-                            Case 1
+                            Case SecCommandBuilder.UserCommand.SetDateAndTime
                                 ' SetDateAndTime
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_SetDateAndTime)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_SetDateAndTime)), UserResponse_SetDateAndTime)
                                 End If
-                            Case 2
+                            Case SecCommandBuilder.UserCommand.GetDateAndTime
                                 ' RequestGetDateAndTime
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_GetDateAndTime)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_GetDateAndTime)), UserResponse_GetDateAndTime)
                                 End If
                             ' 38 or more bytes give GetUserLog3, 36 or 37 give GetUserLog2, 32
                             ' to 35 give GetUserLog, and fewer leave the header view.
-                            Case 3
+                            Case SecCommandBuilder.UserCommand.GetUserLog
                                 ' GetUserLog3
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_GetUserLog3)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_GetUserLog3)), UserResponse_GetUserLog3)
@@ -392,38 +388,38 @@ Public Class SecResponse
                                         End If
                                     End If
                                 End If
-                            Case 4
+                            Case SecCommandBuilder.UserCommand.ClearUserLog
                                 ' ClearUserLog
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_ClearUserLog)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_ClearUserLog)), UserResponse_ClearUserLog)
                                 End If
-                            Case 5
+                            Case SecCommandBuilder.UserCommand.SetFelicaCustomId
                                 ' SetFelicaCustomId
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_SetFelicaCustomId)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_SetFelicaCustomId)), UserResponse_SetFelicaCustomId)
                                 End If
-                            Case 6
+                            Case SecCommandBuilder.UserCommand.GetFelicaCustomId
                                 ' GetFelicaCustomId
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_GetFelicaCustomId)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_GetFelicaCustomId)), UserResponse_GetFelicaCustomId)
                                 End If
-                            Case 7
+                            Case SecCommandBuilder.UserCommand.ClearFelicaCustomId
                                 ' ClearFelicaCustomId
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_ClearFelicaCustomId)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_ClearFelicaCustomId)), UserResponse_ClearFelicaCustomId)
                                 End If
-                            Case 8
+                            Case SecCommandBuilder.UserCommand.ClearParam
                                 ' ClearParam
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_ClearParam)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_ClearParam)), UserResponse_ClearParam)
                                 End If
-                            Case 9
+                            Case SecCommandBuilder.UserCommand.SetUserId
                                 ' SetUserId
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_SetUserId)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_SetUserId)), UserResponse_SetUserId)
                                 End If
                             ' 37 or more bytes give GetUserId2, 21 to 36 give GetUserId.
-                            Case 10
+                            Case SecCommandBuilder.UserCommand.GetUserId
                                 ' GetUserId2
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_GetUserId2)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_GetUserId2)), UserResponse_GetUserId2)
@@ -432,23 +428,23 @@ Public Class SecResponse
                                         Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_GetUserId)), UserResponse_GetUserId)
                                     End If
                                 End If
-                            Case 11
+                            Case SecCommandBuilder.UserCommand.ClearUserId
                                 ' ClearUserId
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_ClearUserId)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_ClearUserId)), UserResponse_ClearUserId)
                                 End If
-                            Case 12
+                            Case SecCommandBuilder.UserCommand.ClearUserIdAll
                                 ' ClearUserIdAll
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_ClearUserIdAll)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_ClearUserIdAll)), UserResponse_ClearUserIdAll)
                                 End If
-                            Case 13
+                            Case SecCommandBuilder.UserCommand.GetSerialNumber
                                 ' GetSerialNumber
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_GetSerialNumber)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_GetSerialNumber)), UserResponse_GetSerialNumber)
                                 End If
                             ' 54 or more bytes give GetCardInfo2, 43 to 53 give GetCardInfo.
-                            Case 14
+                            Case SecCommandBuilder.UserCommand.GetCardInfo
                                 ' GetCardInfo2
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_GetCardInfo2)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_GetCardInfo2)), UserResponse_GetCardInfo2)
@@ -457,32 +453,32 @@ Public Class SecResponse
                                         Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_GetCardInfo)), UserResponse_GetCardInfo)
                                     End If
                                 End If
-                            Case 15
+                            Case SecCommandBuilder.UserCommand.ClearRegist
                                 ' ClearRegist
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_ClearRegist)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_ClearRegist)), UserResponse_ClearRegist)
                                 End If
-                            Case 16
+                            Case SecCommandBuilder.UserCommand.SetMifareCustomId
                                 ' SetMifareCustomId
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_SetMifareCustomId)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_SetMifareCustomId)), UserResponse_SetMifareCustomId)
                                 End If
-                            Case 17
+                            Case SecCommandBuilder.UserCommand.GetMifareCustomId
                                 ' GetMifareCustomId
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_GetMifareCustomId)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_GetMifareCustomId)), UserResponse_GetMifareCustomId)
                                 End If
-                            Case 18
+                            Case SecCommandBuilder.UserCommand.ClearMifareCustomId
                                 ' ClearMifareCustomId
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_ClearMifareCustomId)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_ClearMifareCustomId)), UserResponse_ClearMifareCustomId)
                                 End If
-                            Case &H1000
+                            Case SecCommandBuilder.UserCommand.SetParam
                                 ' SetParam
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_SetParam)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_SetParam)), UserResponse_SetParam)
                                 End If
-                            Case &H1001
+                            Case SecCommandBuilder.UserCommand.GetParam
                                 ' GetParam
                                 If cmd.Length >= Marshal.SizeOf(GetType(UserResponse_GetParam)) Then
                                     Me.mCommand = CType(Marshal.PtrToStructure(buffer, GetType(UserResponse_GetParam)), UserResponse_GetParam)
