@@ -19,9 +19,7 @@ Public Class MifareCustomId
     End Class
 
     ''' <summary>
-    ''' Cap on the total byte count returned by IdSize. The same constant is passed as the number
-    ''' base when LoadCsv and LoadXml parse hex fields, and halved it gives the eight-item limit in
-    ''' LoadXml. Convert accepts only bases 2, 8, 10 and 16.
+    ''' Cap on the total byte count returned by IdSize.
     ''' </summary>
     Public Const MaximumIdSize As Integer = 16
 
@@ -318,9 +316,9 @@ Public Class MifareCustomId
                 ' アイテム数
                 idCount = Convert.ToInt16(lines(0))
                 ' 会社コード
-                ID_Size = Convert.ToUInt16(lines(2), MaximumIdSize)
+                ID_Size = Convert.ToUInt16(lines(2), 16)
                 ' IDモード
-                ID_Mode = CType(Convert.ToUInt16(lines(3), MaximumIdSize), IdMode)
+                ID_Mode = CType(Convert.ToUInt16(lines(3), 16), IdMode)
                 ' ID長
                 ID = CInt(lines(4))
 
@@ -393,7 +391,7 @@ Public Class MifareCustomId
                         For i = 0 To 5
                             ' Bytes are taken two hex digits at a time after the 0x, so 0x0102030405FF
                             ' gives 01, 02, 03, 04, 05, FF. Characters past the 14th are ignored.
-                            Key(i) = Convert.ToByte(KeyStr.Substring((i * 2) + 2, 2), MaximumIdSize)
+                            Key(i) = Convert.ToByte(KeyStr.Substring((i * 2) + 2, 2), 16)
                         Next
                     End If
                     '認証キー
@@ -486,7 +484,7 @@ Public Class MifareCustomId
             ' 会社コード取得
             attr = enk.Attributes("CompanyCode")
             If Not attr Is Nothing Then
-                ID_Size = Convert.ToUInt16(attr.Value, MaximumIdSize)
+                ID_Size = Convert.ToUInt16(attr.Value, 16)
             End If
 
             ' 最終更新日取得
@@ -507,9 +505,9 @@ Public Class MifareCustomId
 
             ' データ読込
             For Each item_xml As XmlNode In enk.ChildNodes
-                ' Only MifareCustomId elements count, up to MaximumIdSize \ 2 = 8. Later ones are
+                ' Only MifareCustomId elements count, up to eight. Later ones are
                 ' dropped without error.
-                If item_xml.Name = "MifareCustomId" AndAlso list.Count < MaximumIdSize \ 2 Then
+                If item_xml.Name = "MifareCustomId" AndAlso list.Count < 8 Then
                     'Mifareカスタム
                     item = New MifareCustomIdItem
 
