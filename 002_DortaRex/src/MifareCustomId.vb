@@ -262,11 +262,11 @@ Public Class MifareCustomId
         ' 行
         Dim lines As String()
         ' 会社コード
-        Dim ID_Size As UShort
+        Dim companyCode As UShort
         ' データ IDモード
         Dim ID_Mode As IdMode
         ' データ ID長
-        Dim ID As Integer
+        Dim idSize As Integer
         ' インデックス
         Dim i As Integer
         ' 項目
@@ -287,11 +287,11 @@ Public Class MifareCustomId
         Dim Key() As Byte = New Byte(MifareKey.KeySize - 1) {}
 
         ' デフォルト引数
-        ID_Size = &H0
+        companyCode = &H0
         ' These defaults stay when the header has fewer than 11 fields. idCount then stays 0, no
         ' records are read and all eight slots are reset.
         ID_Mode = IdMode.FelicaId
-        ID = 0
+        idSize = 0
         lastupdate = DateTime.Now
         value = String.Empty
 
@@ -316,11 +316,11 @@ Public Class MifareCustomId
                 ' アイテム数
                 idCount = Convert.ToInt16(lines(0))
                 ' 会社コード
-                ID_Size = Convert.ToUInt16(lines(2), 16)
+                companyCode = Convert.ToUInt16(lines(2), 16)
                 ' IDモード
                 ID_Mode = CType(Convert.ToUInt16(lines(3), 16), IdMode)
                 ' ID長
-                ID = CInt(lines(4))
+                idSize = CInt(lines(4))
 
                 ' 更新日時用データ
                 Dim year As Integer = CInt(lines(5))
@@ -425,11 +425,10 @@ Public Class MifareCustomId
 
         ' パラメーター
         mCtrlParam.SerialNumber = value
-        ' ID_Size holds the company code parsed from the third header field.
-        mCtrlParam.CtrlCompanyCode = ID_Size
+        mCtrlParam.CtrlCompanyCode = companyCode
         mCtrlParam.IdMode = ID_Mode
         ' The ID length comes from the file header and is not recomputed from item counts.
-        mCtrlParam.IdSize = CByte(ID)
+        mCtrlParam.IdSize = CByte(idSize)
 
         ' 更新日時
         mLastUpdate = lastupdate
@@ -453,12 +452,12 @@ Public Class MifareCustomId
         ' リスト
         Dim list As List(Of MifareCustomIdItem) = New List(Of MifareCustomIdItem)
 
-        ' ID_Size     会社コード
-        Dim ID_Size As UShort = CUShort(0)
+        ' companyCode 会社コード
+        Dim companyCode As UShort = 0
         ' ID_Mode     モード
         Dim ID_Mode As IdMode = IdMode.FelicaId
-        ' ID_Size2    IDサイズ
-        Dim ID As Byte = CByte(0)
+        ' idSize      IDサイズ
+        Dim idSize As Byte = 0
 
         ' 最終更新日
         Dim lastupdate As DateTime = DateTime.Now
@@ -469,42 +468,42 @@ Public Class MifareCustomId
         reader.Load(filename)
 
         ' ルートノード抽出
-        Dim enk As XmlNode
+        Dim root As XmlNode
 
         ' The path is relative to the document, so this matches only the root element.
-        enk = reader.SelectSingleNode("CylebexMifareCustomId_100")
+        root = reader.SelectSingleNode("CylebexMifareCustomId_100")
 
-        If Not enk Is Nothing Then
+        If Not root Is Nothing Then
             ' シリアル番号取得
-            attr = enk.Attributes("SerialNumber")
+            attr = root.Attributes("SerialNumber")
             If Not attr Is Nothing Then
                 value = attr.Value
             End If
 
             ' 会社コード取得
-            attr = enk.Attributes("CompanyCode")
+            attr = root.Attributes("CompanyCode")
             If Not attr Is Nothing Then
-                ID_Size = Convert.ToUInt16(attr.Value, 16)
+                companyCode = Convert.ToUInt16(attr.Value, 16)
             End If
 
             ' 最終更新日取得
-            attr = enk.Attributes("Date")
+            attr = root.Attributes("Date")
             If Not attr Is Nothing Then
                 lastupdate = Convert.ToDateTime(attr.Value)
             End If
             ' ID長
-            attr = enk.Attributes("IDSize")
+            attr = root.Attributes("IDSize")
             If Not attr Is Nothing Then
-                ID = CByte(attr.Value)
+                idSize = CByte(attr.Value)
             End If
             ' IDモード
-            attr = enk.Attributes("IdMode")
+            attr = root.Attributes("IdMode")
             If Not attr Is Nothing Then
                 ID_Mode = CType(CInt(attr.Value), IdMode)
             End If
 
             ' データ読込
-            For Each item_xml As XmlNode In enk.ChildNodes
+            For Each item_xml As XmlNode In root.ChildNodes
                 ' Only MifareCustomId elements count, up to eight. Later ones are
                 ' dropped without error.
                 If item_xml.Name = "MifareCustomId" AndAlso list.Count < 8 Then
@@ -554,10 +553,10 @@ Public Class MifareCustomId
 
             ' パラメーター
             mCtrlParam.SerialNumber = value
-            mCtrlParam.CtrlCompanyCode = ID_Size
+            mCtrlParam.CtrlCompanyCode = companyCode
             ' A file without the IdMode attribute loads as FelicaId.
             mCtrlParam.IdMode = ID_Mode
-            mCtrlParam.IdSize = ID
+            mCtrlParam.IdSize = idSize
 
             ' 更新日時
             mLastUpdate = lastupdate
