@@ -184,7 +184,7 @@ Public Structure Cardid
     If b Is Nothing Then
       Throw New ArgumentNullException()
     End If
-    If b.Length < 16 Then
+    If b.Length < Constants.constBytesOfCardid Then
       Throw New ArgumentException()
     End If
     mId1 = b(0)

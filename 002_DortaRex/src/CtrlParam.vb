@@ -504,14 +504,14 @@ Public Class CtrlParam
 		Set(ByVal value As String)
 			' Assigning Nothing throws NullReferenceException here. The empty string passes both
 			' checks.
-			If value.Length > 16 Then
+			If value.Length > constBytesOfSerialNumber Then
 				Throw New ArgumentException("シリアル番号は16文字以内で入力してください。")
 			End If
 			For i As Integer = 0 To value.Length - 1
 				' Only ASCII digits and letters are allowed, so a serial such as "AB-12" fails at
 				' the hyphen.
-				If "1234567890abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ".Contains(value(i)) = False Then
-					Throw New ArgumentException(String.Format("シリアル番号で使用可能な文字列は ""{0}"" です。", "1234567890abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ"))
+				If constSerialNumberChars.Contains(value(i)) = False Then
+					Throw New ArgumentException(String.Format("シリアル番号で使用可能な文字列は ""{0}"" です。", constSerialNumberChars))
 				End If
 			Next i
 			mSerialNumber = value

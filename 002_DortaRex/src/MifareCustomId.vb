@@ -760,7 +760,7 @@ Public Structure MifareKey
             Throw New ArgumentNullException()
         End If
         ' Only the first six bytes are used. Longer arrays are accepted.
-        If b.Length < 6 Then
+        If b.Length < MifareKey.KeySize Then
             Throw New ArgumentOutOfRangeException()
         End If
 

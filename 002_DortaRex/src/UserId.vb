@@ -251,8 +251,8 @@ Public Class UserId
         sec = CInt(elements(10))
         dt = New DateTime(year, month, day, hour, min, sec)
       End If
-      ' This is the same limit as constUserIdListSize. A larger count rejects the file.
-      If count > 1000 Then
+      ' A count above constUserIdListSize rejects the file.
+      If count > Constants.constUserIdListSize Then
         Throw New UserId.FileFormatException()
       End If
       ' A missing line makes ReadLine return Nothing and Split throw, and the catch below turns
