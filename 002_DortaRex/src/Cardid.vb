@@ -128,8 +128,7 @@ Public Structure Cardid
   ''' Narrowing, so an explicit CType is needed under Option Strict On.
   ''' </summary>
   Public Shared Narrowing Operator CType(obj As String) As Cardid
-    Dim card As New Cardid(obj)
-    Return card
+    Return New Cardid(obj)
   End Operator
   ''' <summary>
   ''' An object that cannot be converted to Cardid gives False instead of throwing.
@@ -389,8 +388,7 @@ Public Class CardidConverter
   ''' </summary>
   Public Overrides Function ConvertFrom(ByVal context As ITypeDescriptorContext, ByVal culture As System.Globalization.CultureInfo, ByVal value As Object) As Object
     If value IsNot Nothing AndAlso value.GetType Is GetType(String) Then
-      Dim val As Cardid, obj As String = CType(value, String)
-      val = New Cardid(obj)
+      Dim obj As String = CType(value, String)
       Return New Cardid(obj)
     Else
       Return MyBase.ConvertFrom(context, culture, value)

@@ -1057,11 +1057,9 @@ Public Class CtrlParam
 		''' <param name="value">変換する値。</param>
 		Overloads Overrides Function ConvertFrom(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal culture As System.Globalization.CultureInfo, ByVal value As Object) As Object
 			If value IsNot Nothing AndAlso value.GetType Is GetType(String) Then
-				Dim uv As UInt16 = 0
 				' Base 16 accepts an optional "0x" prefix. Text that is not hex, or exceeds FFFF,
 				' throws.
-				uv = Convert.ToUInt16(CStr(value), 16)
-				Return uv
+				Return Convert.ToUInt16(CStr(value), 16)
 			End If
 			Return MyBase.ConvertFrom(context, culture, value)
 		End Function
@@ -1075,8 +1073,7 @@ Public Class CtrlParam
 			If value IsNot Nothing AndAlso destinationType Is GetType(String) Then
 				' CUShort accepts any numeric value within 0–65535. For example, 18 becomes "0012"
 				' and InitSysCode &HFFFF shows as "FFFF".
-				Dim ushorthex As String = CUShort(value).ToString("X4")
-				Return ushorthex
+				Return CUShort(value).ToString("X4")
 			End If
 			Return MyBase.ConvertTo(context, culture, value, destinationType)
 		End Function
@@ -1118,10 +1115,8 @@ Public Class CtrlParam
 		''' <param name="value">変換する値。</param>
 		Overloads Overrides Function ConvertFrom(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal culture As System.Globalization.CultureInfo, ByVal value As Object) As Object
 			If value IsNot Nothing AndAlso value.GetType Is GetType(String) Then
-				Dim uv As UInt32 = 0
 				' Same parsing as the UInt16 converter, up to FFFFFFFF.
-				uv = Convert.ToUInt32(CStr(value), 16)
-				Return uv
+				Return Convert.ToUInt32(CStr(value), 16)
 			End If
 			Return MyBase.ConvertFrom(context, culture, value)
 		End Function
@@ -1135,8 +1130,7 @@ Public Class CtrlParam
 			' Only a boxed UInt32 is formatted, as eight hex digits (0x1234 becomes "00001234").
 			' Any other type falls through to the base converter.
 			If value IsNot Nothing AndAlso value.GetType Is GetType(UInt32) AndAlso destinationType Is GetType(String) Then
-				Dim uintstr As String = CUInt(value).ToString("X8")
-				Return uintstr
+				Return CUInt(value).ToString("X8")
 			End If
 			Return MyBase.ConvertTo(context, culture, value, destinationType)
 		End Function

@@ -86,7 +86,6 @@ Public Class FelicaCustomId
     End Sub
     Public Sub SaveXml(ByVal filename As String)
         Dim xmlDoc As New System.Xml.XmlDocument
-        Dim lst As New List(Of FelicaCustomIdItem)
         Dim xmlItem As System.Xml.XmlNode
         Dim xmlAttr As System.Xml.XmlAttribute
         Dim root As System.Xml.XmlNode

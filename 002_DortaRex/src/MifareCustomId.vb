@@ -86,7 +86,7 @@ Public Class MifareCustomId
 
         Dim item As MifareCustomIdItem
         For i As Integer = 0 To Items.Count - 1
-            item = CType(Items(i), MifareCustomIdItem)
+            item = Items(i)
             ret += item.Count
         Next
 
@@ -137,7 +137,7 @@ Public Class MifareCustomId
         Dim AuthKeyStr As String
         Dim AuthKeyByte As Byte()
         For i As Integer = 0 To Items.Count - 1
-            item = CType(Items(i), MifareCustomIdItem)
+            item = Items(i)
             ' The key is written as 0x followed by twelve hex digits, so bytes 01 02 03 04 05 FF
             ' give 0x0102030405FF. LoadCsv parses only this prefix with a length of at least 14.
             AuthKeyStr = "0x"
@@ -170,7 +170,6 @@ Public Class MifareCustomId
         ' アイテム
         Dim index As Integer
         Dim item As MifareCustomIdItem
-        Dim itemList As List(Of FelicaCustomIdItem) = New List(Of FelicaCustomIdItem)
 
         ' タグ
         Dim pi, il As XmlNode
@@ -214,7 +213,7 @@ Public Class MifareCustomId
 
         ' データ
         For index = 0 To Items.Count - 1
-            item = CType(Items(index), MifareCustomIdItem)
+            item = Items(index)
 
             If Not item Is Nothing Then
                 ' タグ作成
@@ -783,10 +782,10 @@ Public Structure MifareKey
                 Try
                     ret(i) = Convert.ToByte(b(i), &H10)
                 Catch ex As Exception
-                    ret(i) = CByte(&H0)
+                    ret(i) = &H0
                 End Try
             Else
-                ret(i) = CByte(&H0)
+                ret(i) = &H0
             End If
         Next i
 

@@ -1611,15 +1611,13 @@ Partial Public Class SecCommandBuilder
     Public Shared Function CreateUserSetDateAndTime(ByVal dt As Date) As SecCommandBuilder
         Dim c As New UserCommand_SetDateAndTime
         c.Command = UserCommand.SetDateAndTime
-        Dim d As UInt32
 
         ' The packet carries whole seconds since constDateBase. CUInt rounds half to even, so 90.5
         ' s becomes 90 and 91.5 s becomes 92. A date before constDateBase, or more than 4294967295
         ' s after it, throws OverflowException. Date subtraction ignores Kind, so dt must already
         ' be in the same time basis as constDateBase.
         Dim ts As TimeSpan = dt - constDateBase
-        d = CUInt(ts.TotalSeconds)
-        c.SetDate = d
+        c.SetDate = CUInt(ts.TotalSeconds)
         Return New SecCommandBuilder(CommandType.User, c)
     End Function
 
@@ -1828,12 +1826,10 @@ Partial Public Class SecCommandBuilder
     Public Shared Function CreateVendorSetDateAndTime(ByVal dt As Date) As SecCommandBuilder
         Dim c As New VendorCommand_SetDateAndTime
         c.Command = VendorCommand.SetDateAndTime
-        Dim d As UInt32
         ' Same conversion as the user command: whole seconds since constDateBase with banker's
         ' rounding. It throws OverflowException outside 0 to 4294967295 s.
         Dim ts As TimeSpan = dt - constDateBase
-        d = CUInt(ts.TotalSeconds)
-        c.SetDate = d
+        c.SetDate = CUInt(ts.TotalSeconds)
         Return New SecCommandBuilder(CommandType.Vendor, c)
     End Function
 

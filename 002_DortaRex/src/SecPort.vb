@@ -425,7 +425,6 @@ Public Class SecPort
         SyncLock mSync
             If mCmdPhase = CmdPhase.Idle Then
                 Dim asyncOp As AsyncOperation
-                Dim FrameType As Byte = 0
 
                 Dim data As Byte()
                 Dim srcData As Byte()
@@ -443,13 +442,11 @@ Public Class SecPort
                     Case CommandType.User
                         If mUserEncryptMode Then
                             Dim temp() As Byte
-                            Dim tempEnc() As Byte
                             Dim seqNumberByte() As Byte = BitConverter.GetBytes(HostToNetworkOrder(UserSequenceNumber))
                             ReDim temp(srcData.Length + seqNumberByte.Length - 1)
                             Array.Copy(seqNumberByte, temp, seqNumberByte.Length)
                             Array.Copy(srcData, 0, temp, seqNumberByte.Length, srcData.Length)
-                            tempEnc = EncryptUserData(temp, UserSessionKey.ToByteArray, UserSessionIv.ToByteArray)
-                            encData = tempEnc
+                            encData = EncryptUserData(temp, UserSessionKey.ToByteArray, UserSessionIv.ToByteArray)
                             Command.SessionKey = UserSessionKey.ToByteArray
                             Command.SessionIv = UserSessionIv.ToByteArray
                         ElseIf mUserAddSequenceNumber Then
@@ -465,13 +462,11 @@ Public Class SecPort
                     Case CommandType.Vendor
                         If mVendorEncryptMode Then
                             Dim temp() As Byte
-                            Dim tempEnc() As Byte
                             Dim seqNumberByte() As Byte = BitConverter.GetBytes(HostToNetworkOrder(VendorSequenceNumber))
                             ReDim temp(srcData.Length + seqNumberByte.Length - 1)
                             Array.Copy(seqNumberByte, temp, seqNumberByte.Length)
                             Array.Copy(srcData, 0, temp, seqNumberByte.Length, srcData.Length)
-                            tempEnc = EncryptVendorData(temp, VendorSessionKey.ToByteArray, VendorSessionIv.ToByteArray)
-                            encData = tempEnc
+                            encData = EncryptVendorData(temp, VendorSessionKey.ToByteArray, VendorSessionIv.ToByteArray)
                             Command.SessionKey = VendorSessionKey.ToByteArray
                             Command.SessionIv = VendorSessionIv.ToByteArray
                         ElseIf mVendorAddSequenceNumber Then
@@ -519,7 +514,7 @@ Public Class SecPort
             ReDim dist(5)
             len = 0
         End If
-        LenByte = BitConverter.GetBytes(HostToNetworkOrder(CType(len, UShort)))
+        LenByte = BitConverter.GetBytes(HostToNetworkOrder(len))
         dist(0) = STX
         dist(1) = CommandType
         dist(2) = LenByte(0)
@@ -801,7 +796,6 @@ Public Class SecPort
                 If UserCertEncryptMode Then
                     Dim key(15) As Byte
                     Dim iv(7) As Byte
-                    Dim mem(7) As Byte
                     Dim tdes As TripleDES
                     Dim trans As ICryptoTransform
 
@@ -877,7 +871,6 @@ Public Class SecPort
 
     End Sub
     Private Sub OnRecvCertificateVendorPass1(ByRef cmd As SecResponse)
-        Dim ClearCryptMode As Boolean = False
         Dim response As SecCommandBuilder.CommandError = cmd.Command.Error
         Dim certPass1 As SecResponse.CertificateResponse_VendorPass1 = Nothing
         Dim success As Boolean = False
@@ -893,7 +886,6 @@ Public Class SecPort
                 If VendorCertEncryptMode Then
                     Dim key(15) As Byte
                     Dim iv(7) As Byte
-                    Dim mem(7) As Byte
                     Dim tdes As TripleDES
                     Dim trans As ICryptoTransform
 

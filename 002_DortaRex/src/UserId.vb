@@ -353,7 +353,6 @@ Public Class UserId
       Dim attr As System.Xml.XmlAttribute
       Dim node As System.Xml.XmlNode
       Dim arItems As New List(Of UserIdItem)
-      Dim ns As System.Xml.XmlNodeList
       Dim i As Integer
       ' With no resolver, the loader does not fetch a DTD or other external resources named in
       ' the document.
