@@ -40,13 +40,13 @@ Public Class EnumDisplayNameConverter
 
         If destinationType Is GetType(String) Then
             ' FlagsAttribute on the enum selects the combined-flags branch.
-            Dim attributeArray As Attribute = Attribute.GetCustomAttribute(EnumType, GetType(FlagsAttribute))
+            Dim flagsAttr As Attribute = Attribute.GetCustomAttribute(EnumType, GetType(FlagsAttribute))
             Dim isFirstItem As Boolean = True
             Dim retVal As String = String.Empty
 
             Dim innerVal As String = String.Empty
 
-            If Not attributeArray Is Nothing Then '### Flagsの場合
+            If Not flagsAttr Is Nothing Then '### Flagsの場合
                 Dim fields As Array = [Enum].GetValues(EnumType)
                 ' Zero has no set bits and so never matches in the loop below. Its name is looked
                 ' up here instead.

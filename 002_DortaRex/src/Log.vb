@@ -285,7 +285,7 @@ Public Class Log
     Public Overridable Sub LoadCsv(ByVal filename As String, Optional ByVal type As LogFileType = LogFileType.System)
         Dim readCount As Integer
         Dim sr As System.IO.StreamReader = Nothing
-        Dim LenArray As String()
+        Dim fields As String()
         Dim LogCount As Integer = 0
         Dim CtrlCompanyCode As UInt16 = 0
         Dim IdMode As IdMode = DortaRex.IdMode.FelicaId
@@ -305,27 +305,27 @@ Public Class Log
             ' On an empty file ReadLine returns Nothing and Split then throws, which ends up
             ' as FileFormatException.
             tmp = sr.ReadLine()
-            LenArray = tmp.Split(d)
+            fields = tmp.Split(d)
             Dim i As Integer
-            For i = 0 To LenArray.Length - 1
-                LenArray(i) = LenArray(i).Trim
+            For i = 0 To fields.Length - 1
+                fields(i) = fields(i).Trim
             Next
             ' With fewer than 11 header fields, _type keeps its default of 0, which matches no
             ' LogFileType, so the type check below always throws.
-            If LenArray.Length >= 11 Then
-                LogCount = CInt(LenArray(0))
+            If fields.Length >= 11 Then
+                LogCount = CInt(fields(0))
                 ' Convert with base 16 accepts the 0x prefix that SaveCsv writes, so "0x0001"
                 ' parses as 1.
-                _type = CType(Convert.ToUInt16(LenArray(1), 16), LogFileType)
-                CtrlCompanyCode = Convert.ToUInt16(LenArray(2), 16)
-                IdMode = CType(Convert.ToInt32(LenArray(3), 16), IdMode)
-                IdSize = Convert.ToInt32(LenArray(4))
-                Dim baseyear As Integer = CInt(LenArray(5))
-                Dim basemonth As Integer = CInt(LenArray(6))
-                Dim basedate As Integer = CInt(LenArray(7))
-                Dim basehour As Integer = CInt(LenArray(8))
-                Dim basemin As Integer = CInt(LenArray(9))
-                Dim basesec As Integer = CInt(LenArray(10))
+                _type = CType(Convert.ToUInt16(fields(1), 16), LogFileType)
+                CtrlCompanyCode = Convert.ToUInt16(fields(2), 16)
+                IdMode = CType(Convert.ToInt32(fields(3), 16), IdMode)
+                IdSize = Convert.ToInt32(fields(4))
+                Dim baseyear As Integer = CInt(fields(5))
+                Dim basemonth As Integer = CInt(fields(6))
+                Dim basedate As Integer = CInt(fields(7))
+                Dim basehour As Integer = CInt(fields(8))
+                Dim basemin As Integer = CInt(fields(9))
+                Dim basesec As Integer = CInt(fields(10))
                 LastUpdate = New DateTime(baseyear, basemonth, basedate, basehour, basemin, basesec)
             End If
             If type <> _type Then
@@ -333,13 +333,13 @@ Public Class Log
             End If
 
             tmp = sr.ReadLine()
-            LenArray = tmp.Split(d)
+            fields = tmp.Split(d)
             Dim j As Integer
-            For j = 0 To LenArray.Length - 1
-                LenArray(j) = LenArray(j).Trim
+            For j = 0 To fields.Length - 1
+                fields(j) = fields(j).Trim
             Next
-            If LenArray.Length >= 1 Then
-                SerialNumber = LenArray(0)
+            If fields.Length >= 1 Then
+                SerialNumber = fields(0)
             End If
 
             ' Skips the dashed separator line.
@@ -352,43 +352,43 @@ Public Class Log
             ' kept, which makes the count check after the loop fail.
             While Not sr.EndOfStream AndAlso readCount < LogCount
                 tmp = sr.ReadLine()
-                LenArray = tmp.Split(d)
-                If LenArray.Length >= 13 Then
-                    For j = 0 To LenArray.Length - 1
-                        LenArray(j) = LenArray(j).Trim
+                fields = tmp.Split(d)
+                If fields.Length >= 13 Then
+                    For j = 0 To fields.Length - 1
+                        fields(j) = fields(j).Trim
                     Next
                     Dim tmplogitem As New LogItem()
                     tmplogitem.DateTime = New Date( _
-                    CInt(LenArray(0)), _
-                    CInt(LenArray(1)), _
-                    CInt(LenArray(2)), _
-                    CInt(LenArray(3)), _
-                    CInt(LenArray(4)), _
-                    CInt(LenArray(5)))
+                    CInt(fields(0)), _
+                    CInt(fields(1)), _
+                    CInt(fields(2)), _
+                    CInt(fields(3)), _
+                    CInt(fields(4)), _
+                    CInt(fields(5)))
 
                     ' Substring starts at 2 to skip the "0x" prefix. For example, "0xA1B2" has
                     ' length 6, so bytes 0 and 1 become A1 and B2 and bytes 2 to 15 stay 0.
                     For j = 0 To v.Length - 1
-                        If LenArray(9).Length >= (j * 2 + 4) Then
-                            v(j) = Convert.ToByte(LenArray(9).Substring((j * 2) + 2, 2), 16)
+                        If fields(9).Length >= (j * 2 + 4) Then
+                            v(j) = Convert.ToByte(fields(9).Substring((j * 2) + 2, 2), 16)
                         Else
                             v(j) = 0
                         End If
                     Next
                     tmplogitem.Cardid = New Cardid(v)
-                    tmplogitem.Number = CType(Convert.ToInt32(LenArray(10), 16), LogNumber)
-                    tmplogitem.CardType = CType(CInt(LenArray(11)), LogCardType)
-                    tmplogitem.KeyStatus = CType(CInt(LenArray(12)), KeyStatus)
+                    tmplogitem.Number = CType(Convert.ToInt32(fields(10), 16), LogNumber)
+                    tmplogitem.CardType = CType(CInt(fields(11)), LogCardType)
+                    tmplogitem.KeyStatus = CType(CInt(fields(12)), KeyStatus)
                     ' Seventeen fields carry the four charge values; an 18th adds the card
                     ' read voltage.
-                    If LenArray.Length >= 17 Then
-                        tmplogitem.OpenChargeTime = CUShort(LenArray(13))
-                        tmplogitem.CloseChargeTime = CUShort(LenArray(14))
-                        tmplogitem.OpenChargeVolt = CUShort(LenArray(15))
-                        tmplogitem.CloseChargeVolt = CUShort(LenArray(16))
+                    If fields.Length >= 17 Then
+                        tmplogitem.OpenChargeTime = CUShort(fields(13))
+                        tmplogitem.CloseChargeTime = CUShort(fields(14))
+                        tmplogitem.OpenChargeVolt = CUShort(fields(15))
+                        tmplogitem.CloseChargeVolt = CUShort(fields(16))
                     End If
-                    If LenArray.Length >= 18 Then
-                        tmplogitem.CardReadVoltage = CUShort(LenArray(17))
+                    If fields.Length >= 18 Then
+                        tmplogitem.CardReadVoltage = CUShort(fields(17))
                     End If
                     _items.Add(tmplogitem)
                 End If
