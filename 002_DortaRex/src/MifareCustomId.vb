@@ -164,52 +164,52 @@ Public Class MifareCustomId
     ''' </summary>
     Public Sub SaveXml(ByVal filename As String)
         ' 基本情報
-        Dim aattr As XmlAttribute
+        Dim attr As XmlAttribute
         ' 文書
-        Dim docA As XmlDocument = New XmlDocument
+        Dim doc As XmlDocument = New XmlDocument
         ' アイテム
         Dim index As Integer
         Dim item As MifareCustomIdItem
 
         ' タグ
-        Dim pi, il As XmlNode
-        pi = docA.CreateXmlDeclaration("1.0", "utf-8", Nothing)
-        docA.AppendChild(pi)
+        Dim pi, root As XmlNode
+        pi = doc.CreateXmlDeclaration("1.0", "utf-8", Nothing)
+        doc.AppendChild(pi)
         ' LoadXml selects exactly this root name and throws FileFormatException for any other.
-        il = docA.CreateElement("CylebexMifareCustomId_100")
-        docA.AppendChild(il)
+        root = doc.CreateElement("CylebexMifareCustomId_100")
+        doc.AppendChild(root)
 
         ' タグに情報追加
         ' 更新日時
-        aattr = docA.CreateAttribute("Date")
+        attr = doc.CreateAttribute("Date")
         ' Written in the current culture's long date and time format. LoadXml parses it with
         ' Convert.ToDateTime, which also follows the current culture, so a file read under another
         ' culture can fail or be read differently.
-        aattr.Value = mLastUpdate.ToLongDateString & " " & _
+        attr.Value = mLastUpdate.ToLongDateString & " " & _
                         mLastUpdate.ToLongTimeString
-        il.Attributes.Append(aattr)
+        root.Attributes.Append(attr)
 
         ' シリアル番号
-        aattr = docA.CreateAttribute("SerialNumber")
-        aattr.Value = mCtrlParam.SerialNumber
-        il.Attributes.Append(aattr)
+        attr = doc.CreateAttribute("SerialNumber")
+        attr.Value = mCtrlParam.SerialNumber
+        root.Attributes.Append(attr)
 
         ' 会社コード
-        aattr = docA.CreateAttribute("CompanyCode")
+        attr = doc.CreateAttribute("CompanyCode")
         ' Four hex digits without a 0x prefix, so 171 becomes 00AB. LoadXml parses it as hex.
-        aattr.Value = mCtrlParam.CtrlCompanyCode.ToString("X4")
-        il.Attributes.Append(aattr)
+        attr.Value = mCtrlParam.CtrlCompanyCode.ToString("X4")
+        root.Attributes.Append(attr)
 
         ' ID 長
-        aattr = docA.CreateAttribute("IDSize")
+        attr = doc.CreateAttribute("IDSize")
         ' Unlike SaveCsv, this stores CtrlParam.IdSize as set, not the sum from IdSize.
-        aattr.Value = mCtrlParam.IdSize.ToString()
-        il.Attributes.Append(aattr)
+        attr.Value = mCtrlParam.IdSize.ToString()
+        root.Attributes.Append(attr)
 
         ' IDモード
-        aattr = docA.CreateAttribute("IdMode")
-        aattr.Value = CStr(CInt(mCtrlParam.IdMode))
-        il.Attributes.Append(aattr)
+        attr = doc.CreateAttribute("IdMode")
+        attr.Value = CStr(CInt(mCtrlParam.IdMode))
+        root.Attributes.Append(attr)
 
         ' データ
         For index = 0 To Items.Count - 1
@@ -218,42 +218,42 @@ Public Class MifareCustomId
             If Not item Is Nothing Then
                 ' タグ作成
                 Dim nod As XmlNode
-                nod = docA.CreateElement("MifareCustomId")
+                nod = doc.CreateElement("MifareCustomId")
 
                 ' ブロック
-                aattr = docA.CreateAttribute("Block")
-                aattr.Value = CStr(item.Block)
-                nod.Attributes.Append(aattr)
+                attr = doc.CreateAttribute("Block")
+                attr.Value = CStr(item.Block)
+                nod.Attributes.Append(attr)
 
                 ' ページ
-                aattr = docA.CreateAttribute("Offset")
-                aattr.Value = CStr(item.Offset)
-                nod.Attributes.Append(aattr)
+                attr = doc.CreateAttribute("Offset")
+                attr.Value = CStr(item.Offset)
+                nod.Attributes.Append(attr)
 
                 ' カウント
-                aattr = docA.CreateAttribute("Count")
-                aattr.Value = CStr(item.Count)
-                nod.Attributes.Append(aattr)
+                attr = doc.CreateAttribute("Count")
+                attr.Value = CStr(item.Count)
+                nod.Attributes.Append(attr)
 
                 ' 認証種別
-                aattr = docA.CreateAttribute("AuthMode")
-                aattr.Value = CStr(CByte(item.AuthMode))
-                nod.Attributes.Append(aattr)
+                attr = doc.CreateAttribute("AuthMode")
+                attr.Value = CStr(CByte(item.AuthMode))
+                nod.Attributes.Append(attr)
 
                 ' 認証キー
-                aattr = docA.CreateAttribute("AuthKey")
+                attr = doc.CreateAttribute("AuthKey")
                 ' Uses MifareKey's String conversion, giving colon-separated hex such as
                 ' 01:02:03:04:05:FF, which the MifareKey(String) constructor reads back.
-                aattr.Value = CStr(item.AuthKey)
-                nod.Attributes.Append(aattr)
+                attr.Value = CStr(item.AuthKey)
+                nod.Attributes.Append(attr)
 
                 ' 追加
-                il.AppendChild(nod)
+                root.AppendChild(nod)
             End If
         Next
 
         ' データ保存
-        docA.Save(filename)
+        doc.Save(filename)
     End Sub
 
     ' ファイル読込
