@@ -731,7 +731,7 @@ lRunExe_Err:
         cmb.Items.Add(New VB6.ListBoxItem("", "-1"))
         While Not rs.EOF
             ' Shows "door：notes" when notes exist, while the item data is the plain door number.
-            cmb.Items.Add(New VB6.ListBoxItem(getDoorNo(stChkNull(rs.Fields("DOORNO").Value, 1), stChkNull(rs.Fields("NOTES").Value, 1)), (stChkNull(rs.Fields("DOORNO").Value, 1))))
+            cmb.Items.Add(New VB6.ListBoxItem(getDoorNo(stChkNull(rs.Fields("DOORNO").Value, 1), stChkNull(rs.Fields("NOTES").Value, 1)), stChkNull(rs.Fields("DOORNO").Value, 1)))
             rs.MoveNext()
         End While
 
@@ -752,11 +752,11 @@ lRunExe_Err:
 
         cmb.Items.Clear()
         cmb.Items.Add(New VB6.ListBoxItem("", "-1"))
-        cmb.Items.Add(New VB6.ListBoxItem("0:有効", CStr("0")))
+        cmb.Items.Add(New VB6.ListBoxItem("0:有効", "0"))
         ' Only 0 means valid; 1 to 9 all show as invalid, though stGetValidFlgCodeData names only
         ' 0 and 1.
         For iCnt = 1 To 9
-            cmb.Items.Add(New VB6.ListBoxItem(CStr(iCnt) & ":無効", CStr(CStr(iCnt))))
+            cmb.Items.Add(New VB6.ListBoxItem(CStr(iCnt) & ":無効", CStr(iCnt)))
         Next iCnt
     End Sub
 
@@ -771,9 +771,9 @@ lRunExe_Err:
 
         cmb.Items.Clear()
         cmb.Items.Add(New VB6.ListBoxItem("", "-1"))
-        cmb.Items.Add(New VB6.ListBoxItem("0:有効", CStr("0")))
+        cmb.Items.Add(New VB6.ListBoxItem("0:有効", "0"))
         For iCnt = 1 To 9
-            cmb.Items.Add(New VB6.ListBoxItem(CStr(iCnt) & ":無効", CStr(CStr(iCnt))))
+            cmb.Items.Add(New VB6.ListBoxItem(CStr(iCnt) & ":無効", CStr(iCnt)))
         Next iCnt
     End Sub
 

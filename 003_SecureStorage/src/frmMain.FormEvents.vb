@@ -10,13 +10,13 @@ Partial Public Class frmMain
 
         ' Index 0 is a blank entry with value -1. The port update treats SelectedIndex 0 or -1 as
         ' unselected.
-        cmbUsbPort.Items.Add(New VB6.ListBoxItem("", CInt("-1")))
-        cmbInfraredPort.Items.Add(New VB6.ListBoxItem("", CInt("-1")))
+        cmbUsbPort.Items.Add(New VB6.ListBoxItem("", -1))
+        cmbInfraredPort.Items.Add(New VB6.ListBoxItem("", -1))
         For i = 0 To 24
             ' The text is one-based and the value zero-based, e.g. "COM3" carries 2. Indexes 1 to
             ' 25 cover COM1 to COM25.
-            cmbUsbPort.Items.Add(New VB6.ListBoxItem("COM" & i + 1, CInt(CStr(i))))
-            cmbInfraredPort.Items.Add(New VB6.ListBoxItem("COM" & i + 1, CInt(CStr(i))))
+            cmbUsbPort.Items.Add(New VB6.ListBoxItem("COM" & i + 1, i))
+            cmbInfraredPort.Items.Add(New VB6.ListBoxItem("COM" & i + 1, i))
         Next
         cmbUsbPort.Text = stGetXml("E_Locker.My.MySettings", "SerialPortName", tSysInfo.AppPath & "Secu2\E_Locker.exe.config", "")
         gsSetCombobox(cmbInfraredPort, stGetIni("COMM", "PORT", tSysInfo.AppPath & "Secu1\E_Locker.ini", ""))

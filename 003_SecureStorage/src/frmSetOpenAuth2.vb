@@ -889,7 +889,7 @@ Ret:
         Rs = Nothing
 
         Try
-            strSql = "SELECT DOORTYPE FROM DOORS WHERE DOORNO=" & stSqlStrChk((iDoorNo), 0)
+            strSql = "SELECT DOORTYPE FROM DOORS WHERE DOORNO=" & stSqlStrChk(iDoorNo, 0)
             DB = DAODBEngine_definst.Workspaces(0).OpenDatabase(tSysInfo.AppPath & "SecureStorage.mdb", False, True, "MS Access;pwd=<DB_PASSWORD>")
             Rs = DB.OpenRecordset(strSql, DAO.RecordsetTypeEnum.dbOpenSnapshot)
 
