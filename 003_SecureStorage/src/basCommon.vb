@@ -368,7 +368,7 @@ Module basCommon
         proc_sec.nLength = Len(proc_sec)
         thread_sec.nLength = Len(thread_sec)
         start_inf.cb = Len(start_inf)
-        start_inf.wShowWindow = 0
+        start_inf.wShowWindow = SW_HIDE
 
         ' Each attempt makes the program's folder the process's current directory, and it stays
         ' that way after return.
@@ -410,7 +410,7 @@ Module basCommon
                 ' reports while the process is still running.
                 WaitForSingleObject(proc_inf.hProcess, &HFFFF)
                 Call GetExitCodeProcess(proc_inf.hProcess, lstart)
-                If lstart <> 259 Then
+                If lstart <> STILL_ACTIVE Then
                     lexec = lstart
                     Exit While
                 End If
@@ -791,7 +791,7 @@ lRunExe_Err:
         strError = New VB6.FixedLengthString(1024)
         ' &H1000 takes the text from the system message table and &H200 leaves inserts unexpanded;
         ' 1024 (&H400) selects the user's default language.
-        aa = FormatMessage(&H1000 Or &H200, vbNullString, lngLastDllError, 1024, strError.Value, Len(strError.Value), 0)
+        aa = FormatMessage(FORMAT_MESSAGE_FROM_SYSTEM Or FORMAT_MESSAGE_IGNORE_INSERTS, vbNullString, lngLastDllError, PROCESS_DEFAULT_LANGUAGE, strError.Value, Len(strError.Value), 0)
 
         ' The result is "code:text", with the text cut at the first null.
         LastDllErrToErrMsg = CStr(lngLastDllError) & ":" & Left(strError.Value, InStr(strError.Value, Chr(0)) - 1)

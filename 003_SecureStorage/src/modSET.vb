@@ -137,7 +137,7 @@ Module modSET
 
         '認証テーブルの削除
         strSql = "DELETE FROM CERTIFICATE WHERE USERID = " & stSqlStrChk(userId, 1)
-        dbOrn.Execute(strSql, 128)
+        dbOrn.Execute(strSql, DAO.RecordsetOptionEnum.dbFailOnError)
 
         cnOrg.CommitTrans()
 
@@ -305,7 +305,7 @@ bDelete_SET_Err:
                              stSqlStrChk(.dgv_SET(2, iRow).Value, 1) & "," & _
                              stSqlStrChk(.dgv_SET(5, iRow).Value, 1) & "," & _
                              stSqlStrChk(.dgv_SET(4, iRow).Value, 1) & ")"
-                    dbOrn.Execute(strSql, 128)
+                    dbOrn.Execute(strSql, DAO.RecordsetOptionEnum.dbFailOnError)
                     .dgv_SET(1, iRow).ReadOnly = True
                 ElseIf .dgv_SET(6, iRow).Value = "U" Then
                     strSql = "UPDATE CERTIFICATE SET " & _
@@ -317,7 +317,7 @@ bDelete_SET_Err:
                     End If
                     strSql = strSql & _
                              " WHERE USERID = " & stSqlStrChk(.dgv_SET(1, iRow).Value, 1)
-                    dbOrn.Execute(strSql, 128)
+                    dbOrn.Execute(strSql, DAO.RecordsetOptionEnum.dbFailOnError)
                 End If
             Next
         End With
