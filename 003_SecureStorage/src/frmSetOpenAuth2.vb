@@ -515,7 +515,7 @@ ErrorPro:
         filNo = FreeFile()
         FileOpen(filNo, paramFile, OpenMode.Output)
 
-        PrintLine(filNo, "0x3200")
+        PrintLine(filNo, CMD_USER_SET)
 
         Dim temp As String
         temp = stFile
@@ -597,7 +597,7 @@ Ret:
         fileNo = FreeFile()
         FileOpen(fileNo, paramFile, OpenMode.Output)
 
-        PrintLine(fileNo, "0x1100")
+        PrintLine(fileNo, CMD_USER_GET)
 
         Dim temp As String
         temp = stFile
@@ -845,7 +845,7 @@ Ret:
         fileNo = FreeFile()
         FileOpen(fileNo, paramFile, OpenMode.Output)
 
-        PrintLine(fileNo, "0x1000")
+        PrintLine(fileNo, CMD_HIST_GET)
 
         Dim temp As String
         temp = stFile

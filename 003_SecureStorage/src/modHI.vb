@@ -108,7 +108,7 @@ Module modHI
         FNum = FreeFile()
         FileOpen(FNum, readcsvpath, OpenMode.Output)
         '0.5秒停止
-        PrintLine(FNum, "0x1000")
+        PrintLine(FNum, CMD_HIST_GET)
         PrintLine(FNum, logfile)
         FileClose(FNum)
         '2014/03/04 delete start

@@ -198,7 +198,7 @@ Module modTS
 
         iFile = CShort(FreeFile())
         FileOpen(iFile, strFilePath, OpenMode.Output)
-        PrintLine(iFile, "0x1000") '開錠履歴出力
+        PrintLine(iFile, CMD_HIST_GET) '開錠履歴出力
         PrintLine(iFile, strLogName)
         FileClose(iFile)
 
@@ -283,7 +283,7 @@ Module modTS
         iFile = CShort(FreeFile())
         FileOpen(iFile, strFilePath, OpenMode.Output)
         ' Uses the same layout as the history parameter file: command code first, then its value.
-        PrintLine(iFile, "0x2000") '時刻設定
+        PrintLine(iFile, CMD_CLOCK_SET) '時刻設定
         PrintLine(iFile, stSecDiff) '実行日付と設定日付の差分（秒）
         FileClose(iFile)
 
