@@ -1229,8 +1229,8 @@ ERROR_EXIT:
         Dim stLine As String
         Dim stUsersID As String
         Dim bTransFlg As Boolean = False
-        Dim stFieldsO As Object
-        Dim stFieldsE As Object
+        Dim stIDm As Object
+        Dim stID As Object
 
         wsNwd = Nothing
 
@@ -1316,11 +1316,11 @@ ERROR_EXIT:
                     ' Each line must have at least three fields; with fewer, arrayData(2) throws
                     ' and the whole import is rolled back. Lines for which stGetUsersID returns an
                     ' empty string are skipped without a message.
-                    stFieldsO = arrayData(1).ToString
-                    stFieldsE = arrayData(2).ToString
+                    stIDm = arrayData(1).ToString
+                    stID = arrayData(2).ToString
 
                     '該当ユーザID取得
-                    stUsersID = stGetUsersID(stFieldsO, stFieldsE)
+                    stUsersID = stGetUsersID(stIDm, stID)
                     'ユーザIDが存在する場合は、データ処理
                     If stUsersID <> "" Then
                         'DOORUSERテーブルの処理

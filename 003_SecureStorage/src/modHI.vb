@@ -549,18 +549,18 @@ Module modHI
                                          , ByRef oRbtn As System.Windows.Forms.RadioButton _
                                          , Optional ByVal pattern As Integer = 0 _
                                                     ) As String
-        Dim Debt As Boolean = True
+        Dim bChecked As Boolean = True
         Dim stColValue As String = ""
 
         If pattern = 0 Then
 
-            ' Debt is always True, so Case Debt matches a checked button. Checked means an exact
+            ' bChecked is always True, so Case bChecked matches a checked button. Checked means an exact
             ' match; unchecked means a partial LIKE match with the Access "*" wildcard.
             Select Case oRbtn.Checked
                 Case False
                     stColValue = stColmun & " LIKE " & stSqlStrChk("*" & stTxt & "*", 1) & " AND "
 
-                Case Debt
+                Case bChecked
                     stColValue = stColmun & "=" & stSqlStrChk(stTxt, 1) & " AND "
             End Select
         Else
@@ -569,7 +569,7 @@ Module modHI
                 Case False
                     stColValue = stColmun & " LIKE '*" & stTxt & "*' AND "
 
-                Case Debt
+                Case bChecked
                     stColValue = stColmun & "=" & stSqlStrChk(stTxt, 0) & " AND "
             End Select
         End If
