@@ -517,9 +517,7 @@ ErrorPro:
 
         PrintLine(filNo, CMD_USER_SET)
 
-        Dim temp As String
-        temp = stFile
-        PrintLine(filNo, temp)
+        PrintLine(filNo, stFile)
 
         FileClose(filNo)
 
@@ -599,9 +597,7 @@ Ret:
 
         PrintLine(fileNo, CMD_USER_GET)
 
-        Dim temp As String
-        temp = stFile
-        PrintLine(fileNo, temp)
+        PrintLine(fileNo, stFile)
 
         FileClose(fileNo)
 
@@ -847,9 +843,7 @@ Ret:
 
         PrintLine(fileNo, CMD_HIST_GET)
 
-        Dim temp As String
-        temp = stFile
-        PrintLine(fileNo, temp)
+        PrintLine(fileNo, stFile)
 
         FileClose(fileNo)
 
