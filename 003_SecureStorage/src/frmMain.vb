@@ -4,9 +4,6 @@ Imports System.Web
 Imports System.Xml.Serialization
 Imports System.Security.Cryptography
 Imports SecureStorage.frmMain
-Imports SecureStorage.BZ
-Imports SecureStorage.BM
-Imports SecureStorage.FM
 #End Region
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class frmMain
