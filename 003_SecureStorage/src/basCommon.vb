@@ -786,12 +786,12 @@ lRunExe_Err:
     '***************************************************************************************
     Function LastDllErrToErrMsg(ByVal lngLastDllError As Integer) As String
         Dim strError As VB6.FixedLengthString
-        Dim aa As Integer
+        Dim lRet As Integer
 
         strError = New VB6.FixedLengthString(1024)
         ' &H1000 takes the text from the system message table and &H200 leaves inserts unexpanded;
         ' 1024 (&H400) selects the user's default language.
-        aa = FormatMessage(FORMAT_MESSAGE_FROM_SYSTEM Or FORMAT_MESSAGE_IGNORE_INSERTS, vbNullString, lngLastDllError, PROCESS_DEFAULT_LANGUAGE, strError.Value, Len(strError.Value), 0)
+        lRet = FormatMessage(FORMAT_MESSAGE_FROM_SYSTEM Or FORMAT_MESSAGE_IGNORE_INSERTS, vbNullString, lngLastDllError, PROCESS_DEFAULT_LANGUAGE, strError.Value, Len(strError.Value), 0)
 
         ' The result is "code:text", with the text cut at the first null.
         LastDllErrToErrMsg = CStr(lngLastDllError) & ":" & Left(strError.Value, InStr(strError.Value, Chr(0)) - 1)
@@ -934,8 +934,8 @@ iSetXml_Err:
     End Function
     Public Function arrayGetSSFCInfo(ByRef frm As frmMain) As String()
         Dim fcNo As New Felica_Nfc_Read.felica_nfc_support()
-        Dim str1 As String
-        Dim str2 As String
+        Dim wNfcId As String
+        Dim wNfcPad As String
         Dim retVal(1) As String
 
         '■ PaSoRi制御APIを初期化
@@ -963,16 +963,16 @@ iSetXml_Err:
                 ' array has two elements holding Nothing.
                 ReDim retVal(1 + tSSFCInfo.ReadBlock) '結果格納ワークエリア(便宜的に2個多く確保しておく)
                 '■ IDmを取得
-                str1 = ""
+                wNfcId = ""
                 For cnt As Integer = 0 To fcNo.NfcId.Length - 1
-                    str1 += fcNo.NfcId(cnt).ToString("X2")
+                    wNfcId += fcNo.NfcId(cnt).ToString("X2")
                 Next
-                str2 = ""
+                wNfcPad = ""
                 For cnt As Integer = 0 To fcNo.NfcPad.Length - 1
-                    str2 += fcNo.NfcPad(cnt).ToString("X2")
+                    wNfcPad += fcNo.NfcPad(cnt).ToString("X2")
                 Next
-                retVal(0) = str1
-                retVal(1) = str2
+                retVal(0) = wNfcId
+                retVal(1) = wNfcPad
                 'ブロックリスト指定.lenは読込ブロック数
                 Dim blockList(0 To 1) As UInt16  'BlockList[1]（ブロック番号)
                 For ix As Integer = 1 To tSSFCInfo.ReadBlock
