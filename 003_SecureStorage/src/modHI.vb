@@ -631,7 +631,7 @@ Module modHI
         rcount(0) = 0
         Dim len As Integer
         Dim datastring As String = ""
-        Dim PareInfo As String = ""
+        Dim IdLen As String = ""
         Dim CardDt As String = ""
 
         If felica.NfcF_Read_For_ReadFelica(rdata, rcount, 1) = True Then
@@ -648,10 +648,10 @@ Module modHI
                 len = Convert.ToInt32(stAry(1) & stAry(0), 16)
                 ' Byte 11 is the ID length in bytes used by getID. Byte 10 picks the record layout
                 ' below.
-                PareInfo = Convert.ToInt32(stAry(11), 16).ToString()
+                IdLen = Convert.ToInt32(stAry(11), 16).ToString()
                 CardDt = Convert.ToInt32(stAry(10), 16).ToString()
 
-                PrintLine(FNum, " " & len & ",0x" & stAry(3) & stAry(2) & ",0x" & stAry(5) & stAry(4) & ",0x" & stAry(10) & "," & PareInfo & "," & Recdate)
+                PrintLine(FNum, " " & len & ",0x" & stAry(3) & stAry(2) & ",0x" & stAry(5) & stAry(4) & ",0x" & stAry(10) & "," & IdLen & "," & Recdate)
 
                 rcount(0) = 1
                 datastring = ""
@@ -688,9 +688,9 @@ Module modHI
 
                             Recdate = getDateFromCard(stAry, 1)
                             If stIDType = 0 Then
-                                stIDm = getIDm(stAry, PareInfo)
+                                stIDm = getIDm(stAry, IdLen)
                             ElseIf stIDType = 2 Then
-                                stIDm = getUID(stAry, PareInfo)
+                                stIDm = getUID(stAry, IdLen)
                             End If
                             PrintLine(FNum, Recdate & "0x" & stAry(5) & stAry(4) & ",0x" & stAry(6) & "," & Convert.ToInt32(stAry(7), 16) & stIDm)
                         Else
@@ -719,7 +719,7 @@ Module modHI
                         If felica.NfcF_Read_For_ReadFelica(rdata, rcount, 1) = True Then
                             datastring = BitConverter.ToString(rdata)
                             stAry = Split(datastring, "-")
-                            stIDm = getID(stAry, PareInfo)
+                            stIDm = getID(stAry, IdLen)
                         Else
                             GoTo READ_FAIL
                         End If
