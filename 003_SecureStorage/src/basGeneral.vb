@@ -8,7 +8,7 @@ Module basGeneral
     Public Sub Main()
 
         Dim iRtn As Short
-        Dim sAPI As String
+        Dim sPath As String
         Dim sSection As String
         Dim sKey As String
         Dim sDefault As String
@@ -63,12 +63,12 @@ Module basGeneral
         ' iniファイル読込でログインフォームか履歴一覧を表示する
         sSection = "SYSTEMINFO"
         sKey = "DoLogin"
-        sAPI = tSysInfo.AppPath & "SecureStorage.ini"
+        sPath = tSysInfo.AppPath & "SecureStorage.ini"
         sDefault = "0"
 
         ' A missing DoLogin key reads as the default "0" and shows the login form. Any other value
         ' opens the main form without login.
-        If stGetIni(sSection, sKey, sAPI, sDefault) = "0" Then
+        If stGetIni(sSection, sKey, sPath, sDefault) = "0" Then
             Call System.Windows.Forms.Application.Run(New frmLogin)
         Else
             Call System.Windows.Forms.Application.Run(New frmMain)
