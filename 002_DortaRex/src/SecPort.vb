@@ -600,7 +600,8 @@ Public Class SecPort
                                 If c = ETX Then
                                     mCmdPhase = CmdPhase.ReceiveBcc
                                 Else
-                                    mCmdPhase = CmdPhase.SendNack
+                                    TimerSerialResponse.Start()
+                                    mCmdPhase = CmdPhase.WaitResponse
                                     WriteData(New Byte() {NACK})
                                 End If
                             Case CmdPhase.ReceiveBcc
@@ -609,7 +610,8 @@ Public Class SecPort
                                     mCmdPhase = CmdPhase.SendAck
                                     retByte(0) = ACK
                                 Else
-                                    mCmdPhase = CmdPhase.SendNack
+                                    TimerSerialResponse.Start()
+                                    mCmdPhase = CmdPhase.WaitResponse
                                     retByte(0) = NACK
                                 End If
                                 WriteData(retByte)
@@ -730,9 +732,6 @@ Public Class SecPort
                     recvCommand = New SecResponse(mReadCommandType, commandData)
                     SendCompletionMethod(recvCommand, excDecrypt, False)
 
-                ElseIf mCmdPhase = CmdPhase.SendNack Then
-                    mCmdPhase = CmdPhase.WaitResponse
-                    TimerSerialResponse.Start()
                 End If
 
             End SyncLock
