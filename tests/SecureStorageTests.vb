@@ -60,41 +60,86 @@ Public Class SecureStorageTests
         Return Xdo("search " & If(wait, "--sync ", "") & "--onlyvisible --name ""^" & name & "$""")
     End Function
 
-    <Fact>
-    Public Sub ExitAfterMessageBoxesEndsTheProgramCleanly()
+    ''' <summary>SecureStorage.exe started from a copy of its build folder (made at the first start), with ConvertFlg and the log folder set in the copy's ini.</summary>
+    Private Function StartCopy(ByVal convertFlg As String) As Process
         Dim app As String = mDir & "app" & Path.DirectorySeparatorChar
         Dim bin As String = Path.Combine(mRoot, "003_SecureStorage", "src", "bin", "Debug", "net48")
-        For Each f In Directory.GetFiles(bin, "*", SearchOption.AllDirectories)
-            Dim copy As String = app & f.Substring(bin.Length + 1)
-            Directory.CreateDirectory(Path.GetDirectoryName(copy))
-            File.Copy(f, copy)
-        Next
-        iSetIni("SYSTEMINFO", "ConvertFlg", "1", app & "SecureStorage.ini")
+        If Not Directory.Exists(app) Then
+            For Each f In Directory.GetFiles(bin, "*", SearchOption.AllDirectories)
+                Dim copy As String = app & f.Substring(bin.Length + 1)
+                Directory.CreateDirectory(Path.GetDirectoryName(copy))
+                File.Copy(f, copy)
+            Next
+        End If
+        iSetIni("SYSTEMINFO", "ConvertFlg", convertFlg, app & "SecureStorage.ini")
         iSetIni("SYSTEMINFO", "DefaultLogDir", app & "SecureLog\", app & "SecureStorage.ini")
         Dim psi As New ProcessStartInfo("mono", "SecureStorage.exe") With {.WorkingDirectory = app, .UseShellExecute = False, .RedirectStandardError = True}
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        Using p = Process.Start(psi)
+        Return Process.Start(psi)
+    End Function
+
+    ''' <summary>
+    ''' Answers the message box that is open or comes next with Return, and waits until it has closed (the next may
+    ''' follow at once). Without a window manager the keys go to the window under the pointer: it is moved there first.
+    ''' </summary>
+    Private Shared Sub AnswerMessageBox(ByVal title As String)
+        Dim box As String = Find(title)
+        Xdo("mousemove --window " & box & " 5 5 key Return")
+        Do While Find(title, False) = box
+            Threading.Thread.Sleep(100)
+        Loop
+    End Sub
+
+    ''' <summary>The program ends within 30 s with exit 0 and nothing on stderr.</summary>
+    Private Shared Sub AssertEndsCleanly(ByVal p As Process, ByVal stderr As Task(Of String))
+        Assert.True(p.WaitForExit(30000))
+        ' Mono's X11 keyboard setup now and then warns that it could not set the X locale modifiers: not the program's.
+        Assert.Equal("", stderr.Result.Replace("Could not set X locale modifiers" & vbLf, ""))
+        Assert.Equal(0, p.ExitCode)
+    End Sub
+
+    <Fact>
+    Public Sub ExitAfterMessageBoxesEndsTheProgramCleanly()
+        Using p = StartCopy("1")
             Dim stderr = p.StandardError.ReadToEndAsync()
             Find("ユーザーID")
             ' Each empty login shows a message box, owned by the login form that stays hidden behind the main window.
             For i As Integer = 1 To 3
                 Xdo("key Return")
-                Find("OK")
-                Xdo("key Return")
-                Do While Find("OK", False) <> ""
-                    Threading.Thread.Sleep(100)
-                Loop
+                AnswerMessageBox("OK")
             Next
             Xdo("type admin")
             Xdo("key Tab")
             Xdo("type admin")
             Xdo("key Return")
             Xdo("mousemove --window " & Find("終了") & " 5 5 click 1")
-            Assert.True(p.WaitForExit(30000))
-            ' Mono's X11 keyboard setup now and then warns that it could not set the X locale modifiers: not the program's.
-            Assert.Equal("", stderr.Result.Replace("Could not set X locale modifiers" & vbLf, ""))
-            Assert.Equal(0, p.ExitCode)
+            AssertEndsCleanly(p, stderr)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub CancelAfterTheConversionsMessagesEndsTheProgramCleanly()
+        ' A folder with a file but no SecureStorage.mdb.
+        Dim old As String = mDir & "Secu2" & Path.DirectorySeparatorChar
+        ' Whether the end trips on the message boxes depends on the order of the finalizers: five starts.
+        For start As Integer = 1 To 5
+            Using p = StartCopy("0")
+                Dim stderr = p.StandardError.ReadToEndAsync()
+                ' Return answers the first start's question Yes.
+                AnswerMessageBox("SecureStorage")
+                ' Message boxes owned by the conversion dialog: the empty path's, then the failed conversion's two.
+                Xdo("mousemove --window " & Find("OK") & " 5 5 click 1")
+                AnswerMessageBox("SecureStorage")
+                Xdo("mousemove --window " & Find("データ移行") & " 50 50 type " & old)
+                Xdo("mousemove --window " & Find("OK") & " 5 5 click 1")
+                AnswerMessageBox("SecureStorage")
+                AnswerMessageBox("SecureStorage")
+                Xdo("mousemove --window " & Find("キャンセル") & " 5 5 click 1")
+                Find("ユーザーID")
+                Xdo("mousemove --window " & Find("キャンセル") & " 5 5 click 1")
+                AssertEndsCleanly(p, stderr)
+            End Using
+        Next
     End Sub
 
     <Fact>

@@ -28,6 +28,9 @@ Module basGeneral
 
             If MsgBox("旧CYLEBEXはインストール済みですか？", MsgBoxStyle.Question + MsgBoxStyle.YesNo, My.Application.Info.Title) = MsgBoxResult.Yes Then
                 frmConvert.ShowDialog()
+                ' Mono gives its message boxes the dialog as owner. Disposing it now, while its fonts live,
+                ' keeps their finalizers at the end from laying it out with finalized fonts.
+                frmConvert.Dispose()
                 ' The conversion rewrote the ini: read the settings again.
                 Call subGetSystemInfo()
             Else
